@@ -1,0 +1,35 @@
+Imports Zalrovan.Mos.Mos2016.Core
+
+Public Class Verifier2_5_3
+	Inherits AbstractSpreadsheetVerifier
+
+	Private Const TargetSheetName As String = "請求書"
+
+	''' <summary>
+	''' Accepted forms of the F16 formula: either order inside the sum, and the sum on either
+	''' side of the multiplication.
+	''' </summary>
+	Private Shared ReadOnly Property CheckFomulaList As List(Of String)
+		Get
+			If _checkFomulaList Is Nothing Then
+				_checkFomulaList = New List(Of String)
+				_checkFomulaList.Add("(F14+F15)*E16")
+				_checkFomulaList.Add("(F15+F14)*E16")
+				_checkFomulaList.Add("E16*(F14+F15)")
+				_checkFomulaList.Add("E16*(F15+F14)")
+			End If
+			Return _checkFomulaList
+		End Get
+	End Property
+	Private Shared _checkFomulaList As List(Of String)
+
+	Protected Overrides Function VerifyInner() As Boolean
+		Dim workSheetIndex As Integer = WorkDocument.GetSheetIndex(TargetSheetName)
+		Dim answerSheetIndex As Integer = AnswerDocument.GetSheetIndex(TargetSheetName)
+
+		' Row 16, column F, checked against the listed forms.
+		If Not IsSameFormulaA1(workSheetIndex, 16, SpreadsheetDocument.GetColumnNumberFromLetter("F"), answerSheetIndex, CheckFomulaList) Then Return False
+
+		Return True
+	End Function
+End Class

@@ -1,0 +1,34 @@
+Imports Zalrovan.Mos.Mos2016.Core
+
+Public Class Verifier2_6_5
+	Inherits AbstractSpreadsheetVerifier
+
+	Private Const TargetSheetName As String = "注文数分析"
+
+	Private ReadOnly Property ExpectedFormulaBaseList As List(Of String)
+		Get
+			If _expectedFormulaBaseList Is Nothing Then
+				_expectedFormulaBaseList = New List(Of String)
+				' Both "<>0" and ">0" are accepted, with or without the average range that
+				' repeats the criteria range, giving four forms.
+				_expectedFormulaBaseList.Add("AVERAGEIF(緑町3月注文数,""<>0"")")
+				_expectedFormulaBaseList.Add("AVERAGEIF(緑町3月注文数,"">0"")")
+				_expectedFormulaBaseList.Add("AVERAGEIF(緑町3月注文数,""<>0"",緑町3月注文数)")
+				_expectedFormulaBaseList.Add("AVERAGEIF(緑町3月注文数,"">0"",緑町3月注文数)")
+			End If
+			Return _expectedFormulaBaseList
+		End Get
+	End Property
+	Private Shared _expectedFormulaBaseList As List(Of String)
+
+	Protected Overrides Function VerifyInner() As Boolean
+		Dim workSheetIndex As Integer = WorkDocument.GetSheetIndex(TargetSheetName)
+		Dim answerSheetIndex As Integer = AnswerDocument.GetSheetIndex(TargetSheetName)
+		If workSheetIndex = -1 OrElse answerSheetIndex = -1 Then Return False
+
+		' Only C5 is checked.
+		If Not IsSameFormulaA1(workSheetIndex, 5, SpreadsheetDocument.GetColumnNumberFromLetter("C"), answerSheetIndex, ExpectedFormulaBaseList) Then Return False
+
+		Return True
+	End Function
+End Class
