@@ -24,7 +24,21 @@ Partial Public Class SpreadsheetDocument
     End Function
 
     Public Function GetSheetNames() As List(Of String)
-        Return Document.WorkbookPart.Workbook.Sheets.Elements(Of Sheet)().Select(Function(s) s.Name.Value).ToList()
+        Return GetSheets().Select(Function(s) s.Name.Value).ToList()
+    End Function
+
+    ''' <summary>The workbook's sheets (worksheets and chart sheets) in their order.</summary>
+    Public Function GetSheets() As List(Of Sheet)
+        Return Document.WorkbookPart.Workbook.Sheets.Elements(Of Sheet)().ToList()
+    End Function
+
+    ''' <summary>The part of the worksheet at this index; Nothing for a chart sheet.</summary>
+    Public Function GetWorkSheetPart(ByVal sheetIndex As Integer) As WorksheetPart
+        Return TryCast(Document.WorkbookPart.GetPartById(GetSheets()(sheetIndex).Id.Value), WorksheetPart)
+    End Function
+
+    Public Function GetWorkSheet(ByVal sheetIndex As Integer) As Worksheet
+        Return GetWorkSheetPart(sheetIndex).Worksheet
     End Function
 
     ''' <summary>"A" gives 1, "Z" 26, "AA" 27.</summary>
