@@ -41,6 +41,12 @@ Partial Public Class SpreadsheetDocument
         Return GetWorkSheetPart(sheetIndex).Worksheet
     End Function
 
+    ''' <summary>The cell at this row and column (both from 1), or Nothing when the sheet has none there.</summary>
+    Public Function GetCell(ByVal sheetIndex As Integer, ByVal rowNumber As Integer, ByVal columnNumber As Integer) As Cell
+        Dim reference As String = GetColumnLetterFromNumber(columnNumber) & rowNumber
+        Return GetWorkSheet(sheetIndex).Descendants(Of Cell)().FirstOrDefault(Function(c) reference.Equals(c.CellReference?.Value))
+    End Function
+
     ''' <summary>"A" gives 1, "Z" 26, "AA" 27.</summary>
     Public Shared Function GetColumnNumberFromLetter(ByVal columnLetter As String) As Integer
         Dim number As Integer = 0
