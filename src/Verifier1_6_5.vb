@@ -44,7 +44,7 @@ Public Class Verifier1_6_5
             Return False
         End If
         Const column = "M"
-        Dim columnNumber = SpreadsheetDocument.GetColumnNumberFromLetter(column)
+        Dim columnNumber = Mos2016.Core.SpreadsheetDocument.GetColumnNumberFromLetter(column)
 
         If sheetIndex = -1 OrElse answerSheetIndex = -1 Then
             Return False

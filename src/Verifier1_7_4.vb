@@ -201,7 +201,7 @@ Public Class Verifier1_7_4
 
                 ' Without a column-level format, each data cell must carry the same number
                 ' format id as the answer's cell.
-                Dim columnNumber = SpreadsheetDocument.GetColumnNumberFromLetter(targetNumberColumn.Value)
+                Dim columnNumber = Mos2016.Core.SpreadsheetDocument.GetColumnNumberFromLetter(targetNumberColumn.Value)
 
                 ' Row 4 is the header row of A4:H26, so only rows 5 to 26 hold data.
                 For rowNumber As Integer = 5 To 26
@@ -237,8 +237,8 @@ Public Class Verifier1_7_4
 
         For Each mistakeCellAddress In MistakeColumnList
 
-            Dim work = WorkDocument.GetCellStyle(workSheetIndex, Integer.Parse(mistakeCellAddress(1)), SpreadsheetDocument.GetColumnNumberFromLetter(mistakeCellAddress(0)))
-            Dim answer = AnswerDocument.GetCellStyle(answerSheetIndex, Integer.Parse(mistakeCellAddress(1)), SpreadsheetDocument.GetColumnNumberFromLetter(mistakeCellAddress(0)))
+            Dim work = WorkDocument.GetCellStyle(workSheetIndex, Integer.Parse(mistakeCellAddress(1)), Mos2016.Core.SpreadsheetDocument.GetColumnNumberFromLetter(mistakeCellAddress(0)))
+            Dim answer = AnswerDocument.GetCellStyle(answerSheetIndex, Integer.Parse(mistakeCellAddress(1)), Mos2016.Core.SpreadsheetDocument.GetColumnNumberFromLetter(mistakeCellAddress(0)))
 
             If Not IsSameCellStyleFull(work, answer) Then
                 Return False
