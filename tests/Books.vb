@@ -1,4 +1,6 @@
 Imports ClosedXML.Excel
+Imports DocumentFormat.OpenXml
+Imports DocumentFormat.OpenXml.Packaging
 Imports Xunit
 Imports Zalrovan.Mos.Mos2016.Core
 
@@ -34,6 +36,47 @@ Public Module Books
         Dim mode = If(real, AbstractSpreadsheetVerifier.TestMode.Real, AbstractSpreadsheetVerifier.TestMode.Practice)
         Return New T().Verify(work, answer, mode, If(subFiles, New IO.FileInfo() {}))
     End Function
+
+    ''' <summary>
+    ''' Gives the sheet a drawing that holds these anchors (xdr:, a:, c: and r: prefixes). Each
+    ''' chart's XML (the inside of c:chartSpace) becomes a chart part, whose id replaces "{chart0}",
+    ''' "{chart1}"... in the anchors.
+    ''' </summary>
+    Public Sub AddDrawing(ByVal document As DocumentFormat.OpenXml.Packaging.SpreadsheetDocument, ByVal sheetIndex As Integer, ByVal anchors As String, ByVal ParamArray charts() As String)
+        Dim sheet = document.WorkbookPart.Workbook.Sheets.Elements(Of Spreadsheet.Sheet)().ElementAt(sheetIndex)
+        Dim sheetPart = CType(document.WorkbookPart.GetPartById(sheet.Id.Value), WorksheetPart)
+        Dim drawings = sheetPart.AddNewPart(Of DrawingsPart)()
+        For i = 0 To charts.Length - 1
+            Dim chart = drawings.AddNewPart(Of ChartPart)()
+            chart.ChartSpace = New DocumentFormat.OpenXml.Drawing.Charts.ChartSpace(
+                "<c:chartSpace " & Namespaces & ">" & charts(i) & "</c:chartSpace>")
+            anchors = anchors.Replace("{chart" & i & "}", drawings.GetIdOfPart(chart))
+        Next
+        drawings.WorksheetDrawing = New DocumentFormat.OpenXml.Drawing.Spreadsheet.WorksheetDrawing(
+            "<xdr:wsDr " & Namespaces & ">" & anchors & "</xdr:wsDr>")
+        ' The drawing goes before the parts that the schema puts after it.
+        Dim drawing = New Spreadsheet.Drawing() With {.Id = sheetPart.GetIdOfPart(drawings)}
+        Dim after = sheetPart.Worksheet.ChildElements.FirstOrDefault(Function(e) TypeOf e Is Spreadsheet.LegacyDrawing OrElse TypeOf e Is Spreadsheet.TableParts OrElse TypeOf e Is Spreadsheet.WorksheetExtensionList)
+        If after Is Nothing Then sheetPart.Worksheet.Append(drawing) Else sheetPart.Worksheet.InsertBefore(drawing, after)
+    End Sub
+
+    ''' <summary>A two-cell anchor from (column, row) to (column, row), counted from 0, around this content.</summary>
+    Public Function Anchor(ByVal fromColumn As Integer, ByVal fromRow As Integer, ByVal toColumn As Integer, ByVal toRow As Integer, ByVal content As String) As String
+        Return String.Format("<xdr:twoCellAnchor><xdr:from><xdr:col>{0}</xdr:col><xdr:colOff>0</xdr:colOff><xdr:row>{1}</xdr:row><xdr:rowOff>0</xdr:rowOff></xdr:from>" &
+                             "<xdr:to><xdr:col>{2}</xdr:col><xdr:colOff>0</xdr:colOff><xdr:row>{3}</xdr:row><xdr:rowOff>0</xdr:rowOff></xdr:to>{4}<xdr:clientData/></xdr:twoCellAnchor>",
+                             fromColumn, fromRow, toColumn, toRow, content)
+    End Function
+
+    ''' <summary>A graphic frame that shows the chart with this relationship id, e.g. "{chart0}".</summary>
+    Public Function ChartFrame(ByVal chartId As String, Optional ByVal name As String = "Chart 1") As String
+        Return "<xdr:graphicFrame macro=""""><xdr:nvGraphicFramePr><xdr:cNvPr id=""2"" name=""" & name & """/><xdr:cNvGraphicFramePr/></xdr:nvGraphicFramePr>" &
+               "<xdr:xfrm><a:off x=""0"" y=""0""/><a:ext cx=""0"" cy=""0""/></xdr:xfrm><a:graphic><a:graphicData uri=""http://schemas.openxmlformats.org/drawingml/2006/chart"">" &
+               "<c:chart r:id=""" & chartId & """/></a:graphicData></a:graphic></xdr:graphicFrame>"
+    End Function
+
+    Private Const Namespaces As String =
+        "xmlns:xdr=""http://schemas.openxmlformats.org/drawingml/2006/spreadsheetDrawing"" xmlns:a=""http://schemas.openxmlformats.org/drawingml/2006/main"" " &
+        "xmlns:c=""http://schemas.openxmlformats.org/drawingml/2006/chart"" xmlns:r=""http://schemas.openxmlformats.org/officeDocument/2006/relationships"""
 
     Private Function NewFile(ByVal name As String) As IO.FileInfo
         Dim folderOfFile = IO.Path.Combine(Folder, Guid.NewGuid().ToString("N"))
