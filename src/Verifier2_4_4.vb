@@ -21,8 +21,6 @@ Public Class Verifier2_4_4
 		Dim workChart As ChartPart = WorkDocument.GetChartParts(workSheetIndex).FirstOrDefault
 		Dim answerChart As ChartPart = AnswerDocument.GetChartParts(answerSheetIndex).FirstOrDefault
 
-		Dim workDrawing As RelativeAnchorSize = workChart.ChartDrawingPart.UserShapes.Elements(Of RelativeAnchorSize)().FirstOrDefault
-		Dim answerDrawing As RelativeAnchorSize = answerChart.ChartDrawingPart.UserShapes.Elements(Of RelativeAnchorSize).FirstOrDefault
 		
 		' すでにテキストボックスが存在する. 文字列をチェックする
 		If workChart.ChartDrawingPart Is Nothing Then Return False
@@ -30,6 +28,8 @@ Public Class Verifier2_4_4
 		' text box to compare.
 		If workChart.ChartDrawingPart.UserShapes.Count = 0 Then Return False
 		If workChart.ChartDrawingPart.UserShapes.Elements(Of RelativeAnchorSize).Count = 0 Then Return False
+		Dim workDrawing As RelativeAnchorSize = workChart.ChartDrawingPart.UserShapes.Elements(Of RelativeAnchorSize)().FirstOrDefault
+		Dim answerDrawing As RelativeAnchorSize = answerChart.ChartDrawingPart.UserShapes.Elements(Of RelativeAnchorSize).FirstOrDefault
 
 
 		Dim workTextBox As Shape = workDrawing.Elements(Of Shape).FirstOrDefault
