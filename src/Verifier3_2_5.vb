@@ -31,7 +31,7 @@ Public Class Verifier3_2_5
         If workSheetProperties Is Nothing Then Return False
 
         If MyBase.IsSameVal_OpenXmlSimpleType(Of DocumentFormat.OpenXml.BooleanValue)(
-                workSheetProperties.PageSetupProperties.FitToPage, answerSheetProperties.PageSetupProperties.FitToPage, Nothing) = False Then Return False
+                workSheetProperties.PageSetupProperties?.FitToPage, answerSheetProperties.PageSetupProperties?.FitToPage, Nothing) = False Then Return False
 
         Dim workTargetSheet As DocumentFormat.OpenXml.Spreadsheet.PageSetup = MyBase.WorkDocument.GetPageSetup(index)
         Dim answerTargetSheet As DocumentFormat.OpenXml.Spreadsheet.PageSetup = MyBase.AnswerDocument.GetPageSetup(answerIndex)

@@ -1,0 +1,178 @@
+Imports ClosedXML.Excel
+Imports DocumentFormat.OpenXml.Packaging
+Imports Xunit
+Imports Zalrovan.Mos.Excel2016
+Imports C = DocumentFormat.OpenXml.Drawing.Charts
+Imports S = DocumentFormat.OpenXml.Spreadsheet
+Imports Xdr = DocumentFormat.OpenXml.Drawing.Spreadsheet
+
+Public Class Chapter3ATests
+
+    ''' <summary>A workbook with these sheets (names split by commas) that change then fills.</summary>
+    Private Shared Function Sheets(ByVal names As String, Optional ByVal change As Action(Of XLWorkbook) = Nothing, Optional ByVal name As String = Nothing) As IO.FileInfo
+        Return Book(Sub(wb)
+                        For Each sheetName In names.Split(","c)
+                            wb.AddWorksheet(sheetName)
+                        Next
+                        change?.Invoke(wb)
+                    End Sub, name)
+    End Function
+
+    ''' <summary>A workbook with one sheet that change fills.</summary>
+    Private Shared Function Sheet(ByVal name As String, ByVal change As Action(Of IXLWorksheet)) As IO.FileInfo
+        Return Sheets(name, Sub(wb) change(wb.Worksheet(1)))
+    End Function
+
+    <Fact>
+    Public Sub Verifier3_1_1_ComparesSheetOrder()
+        Dim answer = Sheets("優勝集計,優勝記録")
+        Assert.True(Check(Of Verifier3_1_1)(answer, answer))
+        Assert.False(Check(Of Verifier3_1_1)(Sheets("優勝記録,優勝集計"), answer))
+        ' Real mode also takes the copied entry sheet, at the answer's place, or its absence.
+        Dim realAnswer = Sheets("優勝集計,優勝記録,2017年秋大会エントリー")
+        Assert.True(Check(Of Verifier3_1_1)(realAnswer, realAnswer, True))
+        Assert.True(Check(Of Verifier3_1_1)(answer, realAnswer, True))
+        Assert.False(Check(Of Verifier3_1_1)(answer, realAnswer))
+        Assert.False(Check(Of Verifier3_1_1)(Sheets("優勝集計,2017年秋大会エントリー,優勝記録"), realAnswer, True))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier3_1_2_ComparesTextOfE3ToH33()
+        Dim answer = Sheet("優勝記録", Sub(ws) ws.Cell("H33").Value = "1位")
+        Assert.True(Check(Of Verifier3_1_2)(answer, answer))
+        Assert.False(Check(Of Verifier3_1_2)(Sheet("優勝記録", Sub(ws) ws.Cell("H33").Value = "2位"), answer))
+    End Sub
+
+    Private Shared Function Link(ByVal target As String) As IO.FileInfo
+        Return Sheets("優勝集計,優勝記録", Sub(wb) wb.Worksheet(1).Cell("A12").Hyperlink = New XLHyperlink(target))
+    End Function
+
+    <Fact>
+    Public Sub Verifier3_1_3_ComparesHyperlinkOfA12()
+        Dim answer = Link("'優勝記録'!A1")
+        Assert.True(Check(Of Verifier3_1_3)(Link("'優勝記録'!A1"), answer))
+        Assert.False(Check(Of Verifier3_1_3)(Link("'優勝記録'!A5"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier3_1_4_ComparesShowFormulas()
+        Dim answer = Sheet("優勝集計", Sub(ws) ws.Cell("A1").FormulaA1 = "1+1")
+        Assert.True(Check(Of Verifier3_1_4)(answer, answer))
+        Assert.False(Check(Of Verifier3_1_4)(Sheet("優勝集計", Sub(ws) ws.ShowFormulas = True), answer))
+    End Sub
+
+    Private Shared Function Entries(ByVal names As String, ByVal bold As Boolean) As IO.FileInfo
+        Return Sheets(names, Sub(wb)
+                                 Dim ws = wb.Worksheet("2017年秋大会エントリー")
+                                 ws.Cell("F16").Value = "16件目"
+                                 ws.Cell("F16").Style.Font.Bold = bold
+                             End Sub)
+    End Function
+
+    <Fact>
+    Public Sub Verifier3_1_5_ComparesCopiedSheetAndReadsTheSourceBook()
+        Dim source = Sheets("2017年秋大会エントリー", Nothing, "2017年エントリー_bp.xlsx")
+        Dim answer = Entries("優勝集計,2017年秋大会エントリー", True)
+        Assert.True(Check(Of Verifier3_1_5)(answer, answer, False, {source}))
+        Assert.False(Check(Of Verifier3_1_5)(Entries("優勝集計,2017年秋大会エントリー", False), answer, False, {source}))
+        Assert.False(Check(Of Verifier3_1_5)(Entries("2017年秋大会エントリー,優勝集計", True), answer, False, {source}))
+        ' Without the source book handed in, it fails.
+        Assert.False(Check(Of Verifier3_1_5)(answer, answer))
+    End Sub
+
+    Private Shared Function Decades(ByVal title As String, ByVal format As String, ByVal range As String) As IO.FileInfo
+        Return Sheet("年代別", Sub(ws)
+                                ws.Cell("A1").Value = title
+                                ws.Range("A1:A6").Style.Fill.BackgroundColor = XLColor.Yellow
+                                ws.Range(range).Style.NumberFormat.Format = format
+                            End Sub)
+    End Function
+
+    <Fact>
+    Public Sub Verifier3_2_1_ComparesTextAndStyleOfA1ToA6()
+        Dim answer = Decades("1980年代の売上", "0", "A2")
+        Assert.True(Check(Of Verifier3_2_1)(answer, answer))
+        Assert.False(Check(Of Verifier3_2_1)(Decades("#REF!", "0", "A2"), answer))
+        Assert.False(Check(Of Verifier3_2_1)(Decades("1980年代の売上", "0.0", "A2"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier3_2_2_ComparesNumberFormatOfB2ToB6AndItsNeighbours()
+        Const Red As String = """¥""#,##0;[Red]""¥""#,##0"
+        Dim answer = Decades("", Red, "B2:B6")
+        ' The listed yen formats stand for one another.
+        Assert.True(Check(Of Verifier3_2_2)(Decades("", """¥""#,##0_);\(""¥""#,##0\)", "B2:B6"), answer))
+        Assert.False(Check(Of Verifier3_2_2)(Decades("", Red, "B2:B5"), answer))
+        ' Formatting spread onto B7 is a mistake.
+        Assert.False(Check(Of Verifier3_2_2)(Decades("", Red, "B2:B7"), answer))
+    End Sub
+
+    Private Shared Function Rule(ByVal range As String) As IO.FileInfo
+        Return Sheet("年代別", Sub(ws) ws.Range(range).AddConditionalFormat().WhenLessThan(-10000).Fill.SetBackgroundColor(XLColor.Red))
+    End Function
+
+    <Fact>
+    Public Sub Verifier3_2_3_ComparesConditionalFormatOfG9ToG93AndItsNeighbours()
+        Dim answer = Rule("G9:G93")
+        Assert.True(Check(Of Verifier3_2_3)(Rule("G9:G93"), answer))
+        Assert.False(Check(Of Verifier3_2_3)(Rule("G9:G92"), answer))
+        ' A rule spread onto G94 is a mistake.
+        Assert.False(Check(Of Verifier3_2_3)(Rule("G9:G94"), answer))
+    End Sub
+
+    ''' <summary>Subtotal rows, rows 4 to 30 grouped (and collapsed), a page break under row 31.</summary>
+    Private Shared Function Outline(ByVal collapse As Boolean) As IO.FileInfo
+        Return Sheet("分類別", Sub(ws)
+                                For Each row In {31, 65, 69, 92, 93}
+                                    ws.Cell(row, 4).Value = "集計" & row
+                                    ws.Cell(row, 6).FormulaA1 = "SUBTOTAL(9,F4:F30)"
+                                Next
+                                ws.Rows(4, 30).Group()
+                                If collapse Then ws.Rows(4, 30).Hide()
+                                ws.PageSetup.AddHorizontalPageBreak(31)
+                            End Sub)
+    End Function
+
+    ''' <summary>A copy with a sort on this key over A4:I91.</summary>
+    Private Shared Function Sorted(ByVal file As IO.FileInfo, ByVal key As String) As IO.FileInfo
+        Return Edit(file, Sub(d)
+                              Dim ws = d.WorkbookPart.WorksheetParts.First().Worksheet
+                              ws.InsertAfter(New S.SortState(New S.SortCondition With {.Reference = key}) With {.Reference = "A4:I91"}, ws.GetFirstChild(Of S.SheetData)())
+                          End Sub)
+    End Function
+
+    <Fact>
+    Public Sub Verifier3_2_4_ComparesOutlineSubtotalsSortAndBreaks()
+        Dim answer = Outline(False)
+        Assert.True(Check(Of Verifier3_2_4)(Sorted(answer, "D4:D91"), answer))
+        Assert.False(Check(Of Verifier3_2_4)(answer, answer))
+        Assert.False(Check(Of Verifier3_2_4)(Sorted(answer, "E4:E91"), answer))
+        Assert.False(Check(Of Verifier3_2_4)(Sorted(Outline(True), "D4:D91"), answer))
+    End Sub
+
+    Private Shared Function Fit(ByVal fitted As String, Optional ByVal landscape As Boolean = False) As IO.FileInfo
+        Return Sheets("年代別,分類別", Sub(wb)
+                                        If fitted <> "" Then wb.Worksheet(fitted).PageSetup.FitToPages(1, 1)
+                                        If landscape Then wb.Worksheet("年代別").PageSetup.PageOrientation = XLPageOrientation.Landscape
+                                    End Sub)
+    End Function
+
+    <Fact>
+    Public Sub Verifier3_2_5_ComparesFitToPageAndTheOtherSheetsPageSetup()
+        Dim answer = Fit("分類別")
+        Assert.True(Check(Of Verifier3_2_5)(answer, answer))
+        Assert.False(Check(Of Verifier3_2_5)(Fit("年代別"), answer))
+        ' The other sheet's page setup changed is a mistake.
+        Assert.False(Check(Of Verifier3_2_5)(Fit("分類別", True), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier3_2_6_ComparesSheetOrderAndAnEmptyReportSheet()
+        Const Names As String = "年代別,分類別,売上報告"
+        Dim answer = Sheets(Names)
+        Assert.True(Check(Of Verifier3_2_6)(answer, answer))
+        Assert.False(Check(Of Verifier3_2_6)(Sheets("分類別,年代別,売上報告"), answer))
+        ' A value left in 売上報告 is a mistake.
+        Assert.False(Check(Of Verifier3_2_6)(Sheets(Names, Sub(wb) wb.Worksheet(3).Cell("B3").Value = 5), answer))
+    End Sub
+End Class
