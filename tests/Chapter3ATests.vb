@@ -175,4 +175,131 @@ Public Class Chapter3ATests
         ' A value left in 売上報告 is a mistake.
         Assert.False(Check(Of Verifier3_2_6)(Sheets(Names, Sub(wb) wb.Worksheet(3).Cell("B3").Value = 5), answer))
     End Sub
+
+    ''' <summary>A sheet with a table over this range (headers 列1, 列2...) that change then sets.</summary>
+    Private Shared Function WithTable(ByVal sheetName As String, ByVal range As String, Optional ByVal change As Action(Of IXLTable) = Nothing) As IO.FileInfo
+        Return Sheet(sheetName, Sub(ws)
+                                    Dim header = ws.Range(range).FirstRow()
+                                    For i = 1 To header.CellCount()
+                                        header.Cell(i).Value = "列" & i
+                                    Next
+                                    ws.Range(range).FirstColumn().Cell(2).Value = "東京"
+                                    change?.Invoke(ws.Range(range).CreateTable())
+                                End Sub)
+    End Function
+
+    <Fact>
+    Public Sub Verifier3_3_1_ComparesStyleOfTheTableOverA4ToG86()
+        Const Name As String = "営業記録（7月）"
+        Dim answer = WithTable(Name, "A4:G86", Sub(t) t.ShowRowStripes = False)
+        Assert.True(Check(Of Verifier3_3_1)(answer, answer))
+        Assert.False(Check(Of Verifier3_3_1)(WithTable(Name, "A4:G86"), answer))
+        Assert.False(Check(Of Verifier3_3_1)(WithTable(Name, "A4:G85", Sub(t) t.ShowRowStripes = False), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier3_3_2_ComparesTextAndFormulasOfRow33()
+        Dim answer = Sheet("6月分集計", Sub(ws) ws.Cell("D33").FormulaA1 = "SUM(D4:D32)")
+        Assert.True(Check(Of Verifier3_3_2)(answer, answer))
+        Assert.False(Check(Of Verifier3_3_2)(Sheet("6月分集計", Sub(ws) ws.Cell("D33").Value = 0), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier3_3_3_ComparesStyleOfTheFirstTable()
+        Dim answer = WithTable("6月分集計", "A3:D20", Sub(t) t.ShowTotalsRow = True)
+        Assert.True(Check(Of Verifier3_3_3)(answer, answer))
+        Assert.False(Check(Of Verifier3_3_3)(WithTable("6月分集計", "A3:D20"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier3_3_4_ComparesFilterOfTheFirstTable()
+        Dim answer = WithTable("6月分集計", "A3:D20", Sub(t) t.AutoFilter.Column(1).AddFilter("東京"))
+        Assert.True(Check(Of Verifier3_3_4)(answer, answer))
+        Assert.False(Check(Of Verifier3_3_4)(WithTable("6月分集計", "A3:D20"), answer))
+    End Sub
+
+    ''' <summary>G4:G8 of 営業成績 hold this formula ({0}: the row), boxed when border.</summary>
+    Private Shared Function Sums(ByVal formula As String, Optional ByVal border As Boolean = True) As IO.FileInfo
+        Return Sheet("営業成績", Sub(ws)
+                                 For row = 4 To 8
+                                     ws.Cell(row, 7).FormulaA1 = String.Format(formula, row)
+                                 Next
+                                 If border Then ws.Range("G4:G8").Style.Border.OutsideBorder = XLBorderStyleValues.Thin
+                             End Sub)
+    End Function
+
+    <Fact>
+    Public Sub Verifier3_4_1_ComparesFormulasAndBordersOfG4ToG8()
+        Dim answer = Sums("SUMIF(テーブル1[支店名],F{0},テーブル1[売上金額])")
+        ' The listed forms with [#All] pass too.
+        Assert.True(Check(Of Verifier3_4_1)(Sums("SUMIF(テーブル1[[#All],[支店名]],F{0},テーブル1[売上金額])"), answer))
+        Assert.False(Check(Of Verifier3_4_1)(Sums("SUMIF(テーブル1[支店名],F4,テーブル1[売上金額])"), answer))
+        Assert.False(Check(Of Verifier3_4_1)(Sums("SUMIF(テーブル1[支店名],F{0},テーブル1[売上金額])", False), answer))
+    End Sub
+
+    ''' <summary>A bar chart (or another kind) of these ranges, with this title and value axis content.</summary>
+    Private Shared Function Chart(ByVal categories As String, ByVal values As String, Optional ByVal kind As String = "bar", Optional ByVal title As String = "上位5位", Optional ByVal valueAxis As String = "") As String
+        Return $"<c:chart><c:title><c:tx><c:rich><a:p><a:r><a:t>{title}</a:t></a:r></a:p></c:rich></c:tx></c:title><c:plotArea><c:{kind}Chart><c:ser>" &
+               $"<c:cat><c:strRef><c:f>成績上位者!{categories}</c:f></c:strRef></c:cat><c:val><c:numRef><c:f>成績上位者!{values}</c:f></c:numRef></c:val>" &
+               $"</c:ser></c:{kind}Chart><c:catAx/><c:valAx>{valueAxis}</c:valAx></c:plotArea></c:chart>"
+    End Function
+
+    Private Const Namespaces As String =
+        "xmlns:xdr=""http://schemas.openxmlformats.org/drawingml/2006/spreadsheetDrawing"" xmlns:a=""http://schemas.openxmlformats.org/drawingml/2006/main"" " &
+        "xmlns:c=""http://schemas.openxmlformats.org/drawingml/2006/chart"" xmlns:r=""http://schemas.openxmlformats.org/officeDocument/2006/relationships"""
+
+    ''' <summary>The sheet 成績上位者 with the chart on it, or beside it on the chart sheet 上位5位グラフ.</summary>
+    Private Shared Function ChartBook(ByVal chartXml As String, ByVal onChartSheet As Boolean) As IO.FileInfo
+        Return Edit(Sheets("成績上位者"),
+            Sub(d)
+                If Not onChartSheet Then
+                    AddDrawing(d, 0, Anchor(0, 0, 6, 15, ChartFrame("{chart0}")), chartXml)
+                    Return
+                End If
+                Dim part = d.WorkbookPart.AddNewPart(Of ChartsheetPart)()
+                Dim drawing = part.AddNewPart(Of DrawingsPart)()
+                drawing.AddNewPart(Of ChartPart)("rId1").ChartSpace = New C.ChartSpace($"<c:chartSpace {Namespaces}>{chartXml}</c:chartSpace>")
+                drawing.WorksheetDrawing = New Xdr.WorksheetDrawing($"<xdr:wsDr {Namespaces}>{Anchor(0, 0, 9, 20, ChartFrame("rId1"))}</xdr:wsDr>")
+                part.Chartsheet = New S.Chartsheet(New S.ChartSheetViews(New S.ChartSheetView With {.WorkbookViewId = 0UI}), New S.Drawing With {.Id = part.GetIdOfPart(drawing)})
+                d.WorkbookPart.Workbook.Sheets.Append(New S.Sheet With {.Name = "上位5位グラフ", .SheetId = 9UI, .Id = d.WorkbookPart.GetIdOfPart(part)})
+            End Sub)
+    End Function
+
+    <Fact>
+    Public Sub Verifier3_4_2_ComparesChartKindAndRanges()
+        Dim answer = ChartBook(Chart("$B$4:$B$8", "$D$4:$D$8"), False)
+        Assert.True(Check(Of Verifier3_4_2)(answer, answer))
+        ' A listed range passes too.
+        Assert.True(Check(Of Verifier3_4_2)(ChartBook(Chart("$B$8:$B$22", "$D$8:$D$22"), False), answer))
+        Assert.False(Check(Of Verifier3_4_2)(ChartBook(Chart("$B$4:$B$8", "$C$4:$C$8"), False), answer))
+        ' Real mode reads the answer's chart sheet, and the work's chart where it is.
+        Dim realAnswer = ChartBook(Chart("$B$4:$B$8", "$D$4:$D$8"), True)
+        Assert.True(Check(Of Verifier3_4_2)(answer, realAnswer, True))
+        Assert.False(Check(Of Verifier3_4_2)(ChartBook(Chart("$B$4:$B$8", "$D$4:$D$8", "line"), True), realAnswer, True))
+    End Sub
+
+    ''' <summary>Display units on the value axis, with a label of this text.</summary>
+    Private Shared Function Units(ByVal unit As String, ByVal label As String) As String
+        Const Body As String = "<a:bodyPr rot=""-5400000"" vert=""horz""/>"
+        Return $"<c:dispUnits><c:builtInUnit val=""{unit}""/><c:dispUnitsLbl><c:tx><c:rich>{Body}<a:p><a:r><a:t>{label}</a:t></a:r></a:p></c:rich></c:tx>" &
+               $"<c:txPr>{Body}<a:p/></c:txPr></c:dispUnitsLbl></c:dispUnits>"
+    End Function
+
+    <Fact>
+    Public Sub Verifier3_4_3_ComparesDisplayUnitsOfTheAxes()
+        Dim thousands = Chart("$B$4:$B$8", "$D$4:$D$8", valueAxis:=Units("thousands", "千"))
+        Dim answer = ChartBook(thousands, False)
+        Assert.True(Check(Of Verifier3_4_3)(answer, answer))
+        Assert.False(Check(Of Verifier3_4_3)(ChartBook(Chart("$B$4:$B$8", "$D$4:$D$8", valueAxis:=Units("millions", "千")), False), answer))
+        Assert.False(Check(Of Verifier3_4_3)(ChartBook(Chart("$B$4:$B$8", "$D$4:$D$8", valueAxis:=Units("thousands", "万")), False), answer))
+        Assert.True(Check(Of Verifier3_4_3)(answer, ChartBook(thousands, True), True))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier3_4_4_ComparesTheChartSheetAndTitle()
+        Dim answer = ChartBook(Chart("$B$4:$B$8", "$D$4:$D$8"), True)
+        Assert.True(Check(Of Verifier3_4_4)(answer, answer))
+        Assert.False(Check(Of Verifier3_4_4)(ChartBook(Chart("$B$4:$B$8", "$D$4:$D$8"), False), answer))
+        Assert.False(Check(Of Verifier3_4_4)(ChartBook(Chart("$B$4:$B$8", "$D$4:$D$8", title:="上位"), True), answer))
+    End Sub
 End Class
