@@ -43,20 +43,20 @@ Public Class Chapter3ATests
         Assert.False(Check(Of Verifier3_1_2)(Sheet("優勝記録", Sub(ws) ws.Cell("H33").Value = "2位"), answer))
     End Sub
 
-    Private Shared Function Link(ByVal target As String) As IO.FileInfo
-        Return Sheets("優勝集計,優勝記録", Sub(wb) wb.Worksheet(1).Cell("A12").Hyperlink = New XLHyperlink(target))
+    Private Shared Function Link(ByVal target As XLHyperlink) As IO.FileInfo
+        Return Sheets("優勝集計,優勝記録", Sub(wb) If target IsNot Nothing Then wb.Worksheet(1).Cell("A12").Hyperlink = target)
     End Function
 
     <Fact>
     Public Sub Verifier3_1_3_ComparesHyperlinkOfA12()
-        Dim answer = Link("'優勝記録'!A1")
-        Assert.True(Check(Of Verifier3_1_3)(Link("'優勝記録'!A1"), answer))
-        Assert.False(Check(Of Verifier3_1_3)(Link("'優勝記録'!A5"), answer))
+        Dim answer = Link(New XLHyperlink("'優勝記録'!A1"))
+        Assert.True(Check(Of Verifier3_1_3)(Link(New XLHyperlink("'優勝記録'!A1")), answer))
+        Assert.False(Check(Of Verifier3_1_3)(Link(New XLHyperlink("'優勝記録'!A5")), answer))
     End Sub
 
     <Fact>
     Public Sub Verifier3_1_4_ComparesShowFormulas()
-        Dim answer = Sheet("優勝集計", Sub(ws) ws.Cell("A1").FormulaA1 = "1+1")
+        Dim answer = Sheets("優勝集計")
         Assert.True(Check(Of Verifier3_1_4)(answer, answer))
         Assert.False(Check(Of Verifier3_1_4)(Sheet("優勝集計", Sub(ws) ws.ShowFormulas = True), answer))
     End Sub
@@ -184,7 +184,8 @@ Public Class Chapter3ATests
                                         header.Cell(i).Value = "列" & i
                                     Next
                                     ws.Range(range).FirstColumn().Cell(2).Value = "東京"
-                                    change?.Invoke(ws.Range(range).CreateTable())
+                                    Dim table = ws.Range(range).CreateTable()
+                                    change?.Invoke(table)
                                 End Sub)
     End Function
 
@@ -201,7 +202,7 @@ Public Class Chapter3ATests
     Public Sub Verifier3_3_2_ComparesTextAndFormulasOfRow33()
         Dim answer = Sheet("6月分集計", Sub(ws) ws.Cell("D33").FormulaA1 = "SUM(D4:D32)")
         Assert.True(Check(Of Verifier3_3_2)(answer, answer))
-        Assert.False(Check(Of Verifier3_3_2)(Sheet("6月分集計", Sub(ws) ws.Cell("D33").Value = 0), answer))
+        Assert.False(Check(Of Verifier3_3_2)(Sheet("6月分集計", Sub(ws) ws.Cell("D33").FormulaA1 = "SUM(D4:D31)"), answer))
     End Sub
 
     <Fact>
@@ -301,5 +302,38 @@ Public Class Chapter3ATests
         Assert.True(Check(Of Verifier3_4_4)(answer, answer))
         Assert.False(Check(Of Verifier3_4_4)(ChartBook(Chart("$B$4:$B$8", "$D$4:$D$8"), False), answer))
         Assert.False(Check(Of Verifier3_4_4)(ChartBook(Chart("$B$4:$B$8", "$D$4:$D$8", title:="上位"), True), answer))
+    End Sub
+
+    <Fact>
+    Public Sub IsSameCellHyperLink_ComparesAddressAndScreenTip()
+        Dim answer = Link(New XLHyperlink(New Uri("https://example.com/"), "tip"))
+        Assert.True(Check(Of Verifier3_1_3)(Link(New XLHyperlink(New Uri("https://example.com/"), "tip")), answer))
+        Assert.False(Check(Of Verifier3_1_3)(Link(New XLHyperlink(New Uri("https://example.com/"), "other")), answer))
+        Assert.False(Check(Of Verifier3_1_3)(Link(Nothing), answer))
+        Assert.True(Check(Of Verifier3_1_3)(Link(Nothing), Link(Nothing)))
+    End Sub
+
+    <Fact>
+    Public Sub IsSameFormulaA1_ReadsEachCellOfASharedFormula()
+        Dim answer = Sums("SUMIF(テーブル1[支店名],F{0},テーブル1[売上金額])")
+        ' As Excel fills down: G4 keeps the text and the range, G5:G8 only the formula's number.
+        Dim filled = Edit(answer, Sub(d)
+                                      For Each f In d.WorkbookPart.WorksheetParts.First().Worksheet.Descendants(Of S.CellFormula)().ToList()
+                                          f.FormulaType = S.CellFormulaValues.Shared
+                                          f.SharedIndex = 0UI
+                                          If CType(f.Parent, S.Cell).CellReference = "G4" Then f.Reference = "G4:G8" Else f.Text = ""
+                                      Next
+                                  End Sub)
+        Assert.True(Check(Of Verifier3_4_1)(filled, answer))
+        Assert.True(Check(Of Verifier3_4_1)(answer, filled))
+    End Sub
+
+    <Fact>
+    Public Sub IsSameTableStyle_ReadsMissingOptionsAsTheirDefaults()
+        Dim answer = WithTable("6月分集計", "A3:D20")
+        Dim without = Function(change As Action(Of S.TableStyleInfo)) Edit(answer, Sub(d) change(d.WorkbookPart.WorksheetParts.First().TableDefinitionParts.First().Table.TableStyleInfo))
+        ' showColumnStripes="0" is the default; showRowStripes="1" is not.
+        Assert.True(Check(Of Verifier3_3_3)(without(Sub(i) i.ShowColumnStripes = Nothing), answer))
+        Assert.False(Check(Of Verifier3_3_3)(without(Sub(i) i.ShowRowStripes = Nothing), answer))
     End Sub
 End Class
