@@ -42,8 +42,9 @@ Partial Public Class SpreadsheetDocument
         Return If(sqref Is Nothing, New String() {}, sqref.Text.Split(" "c))
     End Function
 
-    ''' <summary>The merged range with exactly this reference (e.g. "A1:D1"), or Nothing.</summary>
+    ''' <summary>The merged range with exactly this reference (e.g. "A1:D1"), or Nothing; Nothing too for a missing sheet (-1).</summary>
     Public Function GetMergeCell(ByVal sheetIndex As Integer, ByVal reference As String) As MergeCell
+        If sheetIndex < 0 Then Return Nothing
         Return GetWorkSheet(sheetIndex).Descendants(Of MergeCell)().FirstOrDefault(Function(m) reference.Equals(m.Reference?.Value))
     End Function
 End Class
