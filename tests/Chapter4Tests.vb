@@ -1,0 +1,290 @@
+Imports ClosedXML.Excel
+Imports DocumentFormat.OpenXml.Packaging
+Imports Xunit
+Imports Zalrovan.Mos.Excel2016
+Imports S = DocumentFormat.OpenXml.Spreadsheet
+
+Public Class Chapter4Tests
+
+    ''' <summary>A book of one sheet that fill makes; change, when given, then alters it (the work file).</summary>
+    Private Shared Function Sheet(ByVal name As String, ByVal fill As Action(Of IXLWorksheet), Optional ByVal change As Action(Of IXLWorksheet) = Nothing) As IO.FileInfo
+        Return Book(Sub(wb)
+                        Dim ws = wb.AddWorksheet(name)
+                        fill(ws)
+                        If change IsNot Nothing Then change(ws)
+                    End Sub)
+    End Function
+
+    ''' <summary>Text "R{row}C{column}" in every cell of the block from A1.</summary>
+    Private Shared Sub Fill(ByVal ws As IXLWorksheet, ByVal rows As Integer, ByVal columns As Integer)
+        For r = 1 To rows
+            For c = 1 To columns
+                ws.Cell(r, c).Value = "R" & r & "C" & c
+            Next
+        Next
+    End Sub
+
+    ''' <summary>A book of one sheet whose drawing holds these anchors and charts (see Books.AddDrawing).</summary>
+    Private Shared Function Drawn(ByVal sheetName As String, ByVal anchors As String, ByVal ParamArray charts() As String) As IO.FileInfo
+        Return Edit(Book(Sub(wb) wb.AddWorksheet(sheetName)), Sub(d) AddDrawing(d, 0, anchors, charts))
+    End Function
+
+    Private Shared ReadOnly Frame As String = Anchor(0, 0, 8, 15, ChartFrame("{chart0}"))
+
+    Private Shared Function FirstSheet(ByVal d As SpreadsheetDocument) As S.Worksheet
+        Return d.WorkbookPart.WorksheetParts.First().Worksheet
+    End Function
+
+    <Fact>
+    Public Sub Verifier4_1_1_ComparesTheTableButB3ToH3()
+        Dim answer = Sheet("中央町注文数", Sub(ws) Fill(ws, 24, 9))
+        Assert.True(Check(Of Verifier4_1_1)(Sheet("中央町注文数", Sub(ws) Fill(ws, 24, 9), Sub(ws) ws.Cell("C3").Value = "x"), answer))
+        Assert.False(Check(Of Verifier4_1_1)(Sheet("中央町注文数", Sub(ws) Fill(ws, 24, 9), Sub(ws) ws.Cell("I24").Value = "x"), answer))
+    End Sub
+
+    Private Shared Function Widths(ByVal change As Action(Of IXLWorksheet)) As IO.FileInfo
+        Return Sheet("中央町注文数", Sub(ws) ws.Columns("A:J").Width = 12, change)
+    End Function
+
+    <Fact>
+    Public Sub Verifier4_1_2_ComparesWidthsOfAToJ()
+        Dim answer = Widths(Nothing)
+        Assert.True(Check(Of Verifier4_1_2)(Widths(Sub(ws) ws.Column("K").Width = 30), answer))
+        Assert.False(Check(Of Verifier4_1_2)(Widths(Sub(ws) ws.Column("J").Width = 13), answer))
+    End Sub
+
+    <Fact>
+    Public Sub IsSameColumnWidth_AllowsTheRangeEitherWayAndNeedsAColumnOnBothSides()
+        Dim answer = Widths(Nothing)
+        Assert.True(Check(Of Verifier4_1_2)(Widths(Sub(ws) ws.Column("A").Width = 12.25), answer))
+        Assert.True(Check(Of Verifier4_1_2)(Widths(Sub(ws) ws.Column("A").Width = 11.75), answer))
+        Assert.False(Check(Of Verifier4_1_2)(Widths(Sub(ws) ws.Column("A").Width = 12.3), answer))
+        ' A column left at the default width has no col element.
+        Assert.False(Check(Of Verifier4_1_2)(Sheet("中央町注文数", Sub(ws) ws.Columns("B:J").Width = 12), answer))
+    End Sub
+
+    ''' <summary>A book with the sheets 緑町注文数 and this one, whose A3 reads 緑町 and links to link (Nothing: no link).</summary>
+    Private Shared Function Linked(ByVal sheetName As String, Optional ByVal link As String = "'緑町注文数'!A1", Optional ByVal tip As String = Nothing) As IO.FileInfo
+        Return Book(Sub(wb)
+                        wb.AddWorksheet("緑町注文数")
+                        Dim cell = wb.AddWorksheet(sheetName).Cell("A3")
+                        cell.Value = "緑町"
+                        If link IsNot Nothing Then cell.Hyperlink = New XLHyperlink(link, tip)
+                    End Sub)
+    End Function
+
+    <Fact>
+    Public Sub Verifier4_1_3_ComparesA3AndItsLink_InRealModeOnAnySheetOfItsOwn()
+        Dim answer = Linked("注文数分析")
+        Assert.True(Check(Of Verifier4_1_3)(Linked("注文数分析"), answer))
+        Assert.False(Check(Of Verifier4_1_3)(Linked("注文数分析", Nothing), answer))
+        Dim realAnswer = Linked("緑町注文数分析")
+        Assert.True(Check(Of Verifier4_1_3)(Linked("集計"), realAnswer, True))
+        Assert.False(Check(Of Verifier4_1_3)(Linked("集計", "'緑町注文数'!B1"), realAnswer, True))
+        ' No sheet but the two tables' own: nothing to check.
+        Assert.False(Check(Of Verifier4_1_3)(Linked("中央町注文数"), realAnswer, True))
+    End Sub
+
+    <Fact>
+    Public Sub IsSameCellHyperLink_ComparesAddressAndScreenTip()
+        Dim answer = Linked("注文数分析", "http://example.com/", "tip")
+        Assert.True(Check(Of Verifier4_1_3)(Linked("注文数分析", "http://example.com/", "tip"), answer))
+        Assert.False(Check(Of Verifier4_1_3)(Linked("注文数分析", "http://example.com/", "other"), answer))
+        Assert.False(Check(Of Verifier4_1_3)(Linked("注文数分析", "http://example.org/", "tip"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_1_4_ComparesTheTabColour()
+        Dim tab = Function(color As XLColor) Sheet("緑町注文数分析", Sub(ws) ws.SetTabColor(color))
+        Assert.True(Check(Of Verifier4_1_4)(tab(XLColor.Green), tab(XLColor.Green)))
+        Assert.False(Check(Of Verifier4_1_4)(tab(XLColor.Red), tab(XLColor.Green)))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_1_5_NeedsEverySheetFittedToAPage()
+        Dim fitted = Function(second As Boolean) Book(Sub(wb)
+                                                           wb.AddWorksheet("緑町注文数").PageSetup.FitToPages(1, 1)
+                                                           Dim ws = wb.AddWorksheet("中央町注文数")
+                                                           If second Then ws.PageSetup.FitToPages(1, 1)
+                                                       End Sub)
+        Assert.True(Check(Of Verifier4_1_5)(fitted(True), fitted(True)))
+        Assert.False(Check(Of Verifier4_1_5)(fitted(False), fitted(True)))
+    End Sub
+
+    ''' <summary>
+    ''' The book of tasks 4-2: a data bar on C8:N8 and a rule on C4:N14, sparklines in O3:O14 and
+    ''' (columns) O15, columns B:N grouped.
+    ''' </summary>
+    Private Shared Function Members(Optional ByVal change As Action(Of IXLWorksheet) = Nothing, Optional ByVal barColor As String = "#638EC6") As IO.FileInfo
+        Return Sheet("会員数増減", Sub(ws)
+                                  For r = 3 To 15
+                                      For c = 3 To 14
+                                          ws.Cell(r, c).Value = (r * c) Mod 7 - 3
+                                      Next
+                                  Next
+                                  ws.Range("C8:N8").AddConditionalFormat().DataBar(XLColor.FromHtml(barColor)).LowestValue().HighestValue()
+                                  ws.Range("C4:N14").AddConditionalFormat().WhenLessThan(0).Fill.SetBackgroundColor(XLColor.Red)
+                                  ws.SparklineGroups.Add("O3:O14", "C3:N14")
+                                  ws.SparklineGroups.Add("O15", "C15:N15").SetType(XLSparklineType.Column)
+                                  ws.Columns("B:N").Group()
+                              End Sub, change)
+    End Function
+
+    <Fact>
+    Public Sub Verifier4_2_1_CountsConditionalFormats()
+        Dim answer = Members()
+        Assert.True(Check(Of Verifier4_2_1)(Members(barColor:="#FF0000"), answer))
+        Assert.False(Check(Of Verifier4_2_1)(Members(Sub(ws) ws.Range("C3:N3").AddConditionalFormat().WhenEquals(0).Font.SetBold()), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_2_2_ComparesTheDataBarAndTheRules()
+        Dim answer = Members()
+        Assert.True(Check(Of Verifier4_2_2)(Members(), answer))
+        Assert.False(Check(Of Verifier4_2_2)(Members(barColor:="#FF0000"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_2_3_ComparesTheSparklinesOfO3ToO14()
+        Dim answer = Members()
+        Dim lessO14 = Members(Sub(ws) ws.SparklineGroups.Remove(ws.Cell("O14")))
+        Assert.True(Check(Of Verifier4_2_3)(Members(), answer))
+        Assert.False(Check(Of Verifier4_2_3)(lessO14, answer))
+        Assert.True(Check(Of Verifier4_2_4)(lessO14, answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_2_4_ComparesTheSparklineOfO15()
+        Dim answer = Members()
+        Dim lineO15 = Members(Sub(ws)
+                                  ws.SparklineGroups.Remove(ws.Cell("O15"))
+                                  ws.SparklineGroups.Add("O15", "C15:N15")
+                              End Sub)
+        Assert.True(Check(Of Verifier4_2_4)(Members(), answer))
+        Assert.False(Check(Of Verifier4_2_4)(lineO15, answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_2_5_ComparesTheColumnOutline()
+        Dim answer = Members()
+        Assert.True(Check(Of Verifier4_2_5)(Members(), answer))
+        Assert.False(Check(Of Verifier4_2_5)(Members(Sub(ws) ws.Columns("B:N").Ungroup()), answer))
+    End Sub
+
+    <Fact>
+    Public Sub IsSameOutlineLevel_ComparesLevelAndCollapse()
+        Dim answer = Members()
+        Assert.False(Check(Of Verifier4_2_5)(Members(Sub(ws) ws.Columns("C:D").Group()), answer))
+        Assert.False(Check(Of Verifier4_2_5)(Members(Sub(ws) ws.Columns("B:N").Collapse()), answer))
+    End Sub
+
+    <Fact>
+    Public Sub IsSameSparkLine_ReadsRangesWithoutDollarsOrQuotesAndComparesShownPoints()
+        Dim answer = Members()
+        Dim quoted = Edit(Members(), Sub(d)
+                                         For Each line In FirstSheet(d).Descendants(Of DocumentFormat.OpenXml.Office2010.Excel.Sparkline)()
+                                             line.Formula.Text = line.Formula.Text.Replace("会員数増減!C", "'会員数増減'!$C$").Replace(":N", ":$N$")
+                                         Next
+                                     End Sub)
+        Assert.True(Check(Of Verifier4_2_3)(quoted, answer))
+        Assert.False(Check(Of Verifier4_2_3)(Members(Sub(ws) ws.SparklineGroups.GetSparkline(ws.Cell("O3")).SparklineGroup.SetShowMarkers(XLSparklineMarkers.HighPoint)), answer))
+    End Sub
+
+    <Fact>
+    Public Sub IsSameConditionalFormatting_ComparesTheExtensionListRulesToo()
+        Dim solid = Edit(Members(), Sub(d) FirstSheet(d).Descendants(Of DocumentFormat.OpenXml.Office2010.Excel.DataBar)().First().Gradient = False)
+        Assert.False(Check(Of Verifier4_2_2)(solid, Members()))
+    End Sub
+
+    ''' <summary>A line chart of one series (c:style, line and marker colours) whose style part, when given, has this id.</summary>
+    Private Shared Function Temperatures(ByVal color As String, Optional ByVal style As String = "2", Optional ByVal stylePartId As String = Nothing) As IO.FileInfo
+        Dim chart = Drawn("気温グラフ", Frame, $"<c:style val=""{style}""/><c:chart><c:plotArea><c:lineChart><c:grouping val=""standard""/><c:ser><c:idx val=""0""/><c:order val=""0""/>" &
+                          $"<c:spPr><a:ln><a:solidFill><a:schemeClr val=""{color}""/></a:solidFill></a:ln></c:spPr><c:marker><c:symbol val=""circle""/><c:spPr><a:solidFill><a:schemeClr val=""{color}""/></a:solidFill>" &
+                          "<a:ln><a:noFill/></a:ln></c:spPr></c:marker></c:ser><c:axId val=""1""/><c:axId val=""2""/></c:lineChart></c:plotArea></c:chart>")
+        If stylePartId Is Nothing Then Return chart
+        Return Edit(chart, Sub(d)
+                               Dim part = d.WorkbookPart.WorksheetParts.First().DrawingsPart.ChartParts.First().AddNewPart(Of ChartStylePart)()
+                               Using stream = part.GetStream(), writer As New IO.StreamWriter(stream)
+                                   writer.Write($"<cs:chartStyle xmlns:cs=""http://schemas.microsoft.com/office/drawing/2012/chartStyle"" id=""{stylePartId}""/>")
+                               End Using
+                           End Sub)
+    End Function
+
+    <Fact>
+    Public Sub Verifier4_4_4_ComparesChartStyleAndSeriesColours()
+        Dim answer = Temperatures("accent2")
+        Assert.True(Check(Of Verifier4_4_4)(Temperatures("accent2"), answer))
+        Assert.False(Check(Of Verifier4_4_4)(Temperatures("accent1"), answer))
+        Assert.False(Check(Of Verifier4_4_4)(Temperatures("accent2", "3"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub GetChartStyleId_TakesTheStylePartBeforeCStyle()
+        Dim answer = Temperatures("accent2", "2", "227")
+        Assert.True(Check(Of Verifier4_4_4)(Temperatures("accent2", "3", "227"), answer))
+        Assert.False(Check(Of Verifier4_4_4)(Temperatures("accent2", "2", "228"), answer))
+        ' The same c:style without the part is not the same.
+        Assert.False(Check(Of Verifier4_4_4)(Temperatures("accent2"), answer))
+    End Sub
+
+    ''' <summary>The book of tasks 4-5-1 to 4-5-3: formulas in F3:F22 and (percent) I3:I22.</summary>
+    Private Shared Function Grades(Optional ByVal change As Action(Of IXLWorksheet) = Nothing) As IO.FileInfo
+        Return Sheet("成績最優秀者", Sub(ws)
+                                    For r = 3 To 22
+                                        ws.Cell(r, "F").FormulaA1 = $"D{r}/E{r}"
+                                        ws.Cell(r, "I").FormulaA1 = $"H{r}/D{r}"
+                                    Next
+                                    ws.Range("I3:I22").Style.NumberFormat.NumberFormatId = 9
+                                End Sub, change)
+    End Function
+
+    <Fact>
+    Public Sub Verifier4_5_1_ComparesTheFormulasOfF3ToF22()
+        Assert.True(Check(Of Verifier4_5_1)(Grades(), Grades()))
+        Assert.False(Check(Of Verifier4_5_1)(Grades(Sub(ws) ws.Cell("F22").FormulaA1 = "D22*E22"), Grades()))
+    End Sub
+
+    ''' <summary>The book with F3:F22 as one shared formula, written in F3.</summary>
+    Private Shared Function SharedFormulas(ByVal formula As String) As IO.FileInfo
+        Return Edit(Grades(), Sub(d)
+                                  For Each cell In FirstSheet(d).Descendants(Of S.Cell)().Where(Function(c) c.CellReference.Value.StartsWith("F"))
+                                      Dim first = cell.CellReference.Value = "F3"
+                                      cell.CellFormula = New S.CellFormula(If(first, formula, "")) With {
+                                          .FormulaType = S.CellFormulaValues.Shared, .SharedIndex = 0UI, .Reference = If(first, "F3:F22", Nothing)}
+                                  Next
+                              End Sub)
+    End Function
+
+    <Fact>
+    Public Sub IsSameFormulaA1_WritesOutSharedFormulasForEachCell()
+        Assert.True(Check(Of Verifier4_5_1)(SharedFormulas("D3/E3"), Grades()))
+        ' An absolute reference stays where it is.
+        Assert.False(Check(Of Verifier4_5_1)(SharedFormulas("D3/$E$3"), Grades()))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_5_2_ComparesFormulasAndThePercentStyle()
+        ' A different font fails the style comparison, but the built-in percent format still passes.
+        Assert.True(Check(Of Verifier4_5_2)(Grades(Sub(ws) ws.Range("I3:I22").Style.Font.Bold = True), Grades()))
+        Assert.False(Check(Of Verifier4_5_2)(Grades(Sub(ws) ws.Cell("I9").Style.NumberFormat.Format = "0.0%"), Grades()))
+        Assert.False(Check(Of Verifier4_5_2)(Grades(Sub(ws) ws.Cell("I9").FormulaA1 = "H9/E9"), Grades()))
+    End Sub
+
+    ''' <summary>The book with this odd-page header and footer (Nothing: none).</summary>
+    Private Shared Function Printed(ByVal header As String, ByVal footer As String) As IO.FileInfo
+        Return Edit(Grades(), Sub(d)
+                                  Dim texts = FirstSheet(d).GetFirstChild(Of S.HeaderFooter)()
+                                  If header IsNot Nothing Then texts.Append(New S.OddHeader(header))
+                                  If footer IsNot Nothing Then texts.Append(New S.OddFooter(footer))
+                              End Sub)
+    End Function
+
+    <Fact>
+    Public Sub Verifier4_5_3_ComparesFooterAndHeader_TheTaskFooterPassingToo()
+        Dim answer = Printed(Nothing, "&C機密")
+        Assert.True(Check(Of Verifier4_5_3)(Printed(Nothing, "&C機密"), answer))
+        Assert.True(Check(Of Verifier4_5_3)(Printed(Nothing, "&L&A&C&B 機密&B&R&P ページ"), answer))
+        Assert.False(Check(Of Verifier4_5_3)(Printed(Nothing, "&R機密"), answer))
+        Assert.False(Check(Of Verifier4_5_3)(Printed("&C機密", "&C機密"), answer))
+    End Sub
+End Class
