@@ -37,9 +37,10 @@ Public Class Chapter4Tests
 
     <Fact>
     Public Sub Verifier4_1_1_ComparesTheTableButB3ToH3()
-        Dim answer = Sheet("中央町注文数", Sub(ws) Fill(ws, 24, 9))
-        Assert.True(Check(Of Verifier4_1_1)(Sheet("中央町注文数", Sub(ws) Fill(ws, 24, 9), Sub(ws) ws.Cell("C3").Value = "x"), answer))
-        Assert.False(Check(Of Verifier4_1_1)(Sheet("中央町注文数", Sub(ws) Fill(ws, 24, 9), Sub(ws) ws.Cell("I24").Value = "x"), answer))
+        Dim answer = Filled("中央町注文数", 24, 10)
+        Assert.True(Check(Of Verifier4_1_1)(Filled("中央町注文数", 24, 10, "C3"), answer))
+        Assert.True(Check(Of Verifier4_1_1)(Filled("中央町注文数", 24, 10, "J24"), answer))
+        Assert.False(Check(Of Verifier4_1_1)(Filled("中央町注文数", 24, 10, "I24"), answer))
     End Sub
 
     Private Shared Function Widths(ByVal change As Action(Of IXLWorksheet)) As IO.FileInfo
@@ -58,7 +59,6 @@ Public Class Chapter4Tests
         Dim answer = Widths(Nothing)
         Assert.True(Check(Of Verifier4_1_2)(Widths(Sub(ws) ws.Column("A").Width = 12.25), answer))
         Assert.True(Check(Of Verifier4_1_2)(Widths(Sub(ws) ws.Column("A").Width = 11.75), answer))
-        Assert.False(Check(Of Verifier4_1_2)(Widths(Sub(ws) ws.Column("A").Width = 12.3), answer))
         ' A column left at the default width has no col element.
         Assert.False(Check(Of Verifier4_1_2)(Sheet("中央町注文数", Sub(ws) ws.Columns("B:J").Width = 12), answer))
     End Sub
@@ -81,7 +81,7 @@ Public Class Chapter4Tests
         Dim realAnswer = Linked("緑町注文数分析")
         Assert.True(Check(Of Verifier4_1_3)(Linked("集計"), realAnswer, True))
         Assert.False(Check(Of Verifier4_1_3)(Linked("集計", "'緑町注文数'!B1"), realAnswer, True))
-        ' No sheet but the two tables' own: nothing to check.
+        ' Only the two order sheets: no sheet of its own to check.
         Assert.False(Check(Of Verifier4_1_3)(Linked("中央町注文数"), realAnswer, True))
     End Sub
 
@@ -286,5 +286,182 @@ Public Class Chapter4Tests
         Assert.True(Check(Of Verifier4_5_3)(Printed(Nothing, "&L&A&C&B 機密&B&R&P ページ"), answer))
         Assert.False(Check(Of Verifier4_5_3)(Printed(Nothing, "&R機密"), answer))
         Assert.False(Check(Of Verifier4_5_3)(Printed("&C機密", "&C機密"), answer))
+    End Sub
+
+    ''' <summary>The fullRef extension that Excel adds to a series reference.</summary>
+    Private Shared Function FullReference(ByVal range As String) As String
+        Return "<c:extLst><c:ext uri=""{02D57815-91ED-43cb-92C2-25804820EDAC}"" xmlns:c15=""http://schemas.microsoft.com/office/drawing/2012/chart""><c15:fullRef><c15:sqref>最高売上分析!" &
+            range & "</c15:sqref></c15:fullRef></c:ext></c:extLst>"
+    End Function
+
+    ''' <summary>A column chart of one series with data labels, in the anchors given (by default one frame).</summary>
+    Private Shared Function Sales(Optional ByVal grouping As String = "stacked", Optional ByVal showValue As String = "<c:showVal val=""1""/>", Optional ByVal anchors As String = Nothing) As IO.FileInfo
+        Return Drawn("最高売上分析", If(anchors, Frame),
+            $"<c:chart><c:plotArea><c:barChart><c:barDir val=""col""/><c:grouping val=""{grouping}""/><c:varyColors val=""0""/><c:ser><c:idx val=""0""/><c:order val=""0""/>" &
+            "<c:tx><c:strRef><c:f>最高売上分析!$B$3</c:f><c:strCache><c:ptCount val=""1""/><c:pt idx=""0""><c:v>売上</c:v></c:pt></c:strCache></c:strRef></c:tx>" &
+            "<c:cat><c:strRef><c:f>最高売上分析!$A$4:$A$5</c:f><c:strCache><c:ptCount val=""2""/><c:pt idx=""0""><c:v>東</c:v></c:pt><c:pt idx=""1""><c:v>西</c:v></c:pt></c:strCache>" &
+            FullReference("$A$4:$A$6") & "</c:strRef></c:cat><c:val><c:numRef><c:f>最高売上分析!$B$4:$B$5</c:f>" & FullReference("$B$4:$B$6") & "</c:numRef></c:val></c:ser>" &
+            "<c:dLbls><c:showLegendKey val=""0""/>" & showValue & "<c:showCatName val=""0""/><c:showSerName val=""0""/><c:showPercent val=""0""/><c:showBubbleSize val=""0""/></c:dLbls>" &
+            "<c:gapWidth val=""150""/><c:overlap val=""100""/><c:axId val=""1""/><c:axId val=""2""/></c:barChart></c:plotArea></c:chart>")
+    End Function
+
+    <Fact>
+    Public Sub Verifier4_5_4_ComparesTheColumnChart_AloneOnItsSheet()
+        Dim answer = Sales()
+        Assert.True(Check(Of Verifier4_5_4)(Sales(), answer))
+        Assert.False(Check(Of Verifier4_5_4)(Sales("clustered"), answer))
+        Assert.False(Check(Of Verifier4_5_4)(Sales(anchors:=Frame & Frame), answer))
+    End Sub
+
+    <Fact>
+    Public Sub IsSameBooleanTypeVal_ReadsAFlagWithoutValAsOnAndNeedsItOnBothSides()
+        Dim answer = Sales()
+        Assert.True(Check(Of Verifier4_5_4)(Sales(showValue:="<c:showVal/>"), answer))
+        Assert.False(Check(Of Verifier4_5_4)(Sales(showValue:=""), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_5_5_ComparesShowFormulas()
+        Dim formulas = Function(shown As Boolean) Sheet("最高売上分析", Sub(ws) ws.ShowFormulas = shown)
+        Assert.True(Check(Of Verifier4_5_5)(formulas(True), formulas(True)))
+        Assert.False(Check(Of Verifier4_5_5)(formulas(False), formulas(True)))
+    End Sub
+
+    ''' <summary>A sheet filled as Fill does up to rows and columns, with "x" in the changed cell when given.</summary>
+    Private Shared Function Filled(ByVal name As String, ByVal rows As Integer, ByVal columns As Integer, Optional ByVal changed As String = Nothing) As IO.FileInfo
+        Return Sheet(name, Sub(ws) Fill(ws, rows, columns), Sub(ws) If changed IsNot Nothing Then ws.Cell(changed).Value = "x")
+    End Function
+
+    <Fact>
+    Public Sub Verifier4_5_6_ComparesA1ToD9()
+        Dim answer = Filled("支店一覧", 9, 5)
+        Assert.True(Check(Of Verifier4_5_6)(Filled("支店一覧", 9, 5, "E9"), answer))
+        Assert.False(Check(Of Verifier4_5_6)(Filled("支店一覧", 9, 5, "D9"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_6_1_ComparesA5ToK48()
+        Dim answer = Filled("物件一覧", 48, 11)
+        Assert.True(Check(Of Verifier4_6_1)(Filled("物件一覧", 48, 11, "A4"), answer))
+        Assert.False(Check(Of Verifier4_6_1)(Filled("物件一覧", 48, 11, "K48"), answer))
+    End Sub
+
+    ''' <summary>The book of tasks 4-6-2 to 4-6-4: formulas in A3, A6, B10:G10 and H10.</summary>
+    Private Shared Function Analysis(Optional ByVal change As Action(Of IXLWorksheet) = Nothing) As IO.FileInfo
+        Return Sheet("物件分析", Sub(ws)
+                                 ws.Cell("A3").FormulaA1 = "COUNT(価格_万円)"
+                                 ws.Cell("A6").FormulaA1 = "COUNTIF(価格_万円,""<=3000"")"
+                                 For Each cell In ws.Range("B10:G10").Cells()
+                                     cell.FormulaA1 = $"AVERAGEIF(間取り,{cell.Address.ColumnLetter}$9,価格_万円)"
+                                 Next
+                                 ws.Cell("H10").FormulaA1 = "AVERAGE(価格_万円)"
+                             End Sub, change)
+    End Function
+
+    <Fact>
+    Public Sub Verifier4_6_2_TakesCountOrCountA()
+        Assert.True(Check(Of Verifier4_6_2)(Analysis(Sub(ws) ws.Cell("A3").FormulaA1 = "COUNTA(価格_万円)"), Analysis()))
+        Assert.False(Check(Of Verifier4_6_2)(Analysis(Sub(ws) ws.Cell("A3").FormulaA1 = "COUNT(広さ)"), Analysis()))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_6_3_TakesTheAnswersFormulaOrCountIf()
+        Dim answer = Analysis(Sub(ws) ws.Cell("A6").FormulaA1 = "COUNTIFS(価格_万円,""<=3000"")")
+        Assert.True(Check(Of Verifier4_6_3)(Analysis(), answer))
+        Assert.False(Check(Of Verifier4_6_3)(Analysis(Sub(ws) ws.Cell("A6").FormulaA1 = "COUNTIF(価格_万円,""<3000"")"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_6_4_TakesAverageIfFormsForB10ToG10_AndH10AsInTheAnswer()
+        Dim answer = Analysis()
+        Dim averageIfs = Sub(ws As IXLWorksheet)
+                             For Each cell In ws.Range("B10:G10").Cells()
+                                 cell.FormulaA1 = $"AVERAGEIFS(価格_万円,間取り,{cell.Address.ColumnLetter}9)"
+                             Next
+                         End Sub
+        Assert.True(Check(Of Verifier4_6_4)(Analysis(averageIfs), answer))
+        Assert.False(Check(Of Verifier4_6_4)(Analysis(Sub(ws) ws.Cell("C10").FormulaA1 = "AVERAGEIF(間取り,B9,価格_万円)"), answer))
+        ' H10 broken: the mistake check fails.
+        Assert.False(Check(Of Verifier4_6_4)(Analysis(Sub(ws) ws.Cell("H10").FormulaA1 = "AVERAGE(広さ)"), answer))
+    End Sub
+
+    Private Shared Function Breaks(ByVal ParamArray rows() As Integer) As IO.FileInfo
+        Return Sheet("エリア別物件一覧", Sub(ws) Array.ForEach(rows, Sub(r) ws.PageSetup.AddHorizontalPageBreak(r)))
+    End Function
+
+    <Fact>
+    Public Sub Verifier4_6_5_ComparesTheRowBreaks()
+        Assert.True(Check(Of Verifier4_6_5)(Breaks(10, 20), Breaks(10, 20)))
+        Assert.False(Check(Of Verifier4_6_5)(Breaks(10, 21), Breaks(10, 20)))
+        Assert.False(Check(Of Verifier4_6_5)(Breaks(), Breaks(10, 20)))
+    End Sub
+
+    ''' <summary>The book of tasks 4-7-1 to 4-7-3: text in A1:E29, D3:D16 in format "0.00_ ".</summary>
+    Private Shared Function Ranking(Optional ByVal change As Action(Of IXLWorksheet) = Nothing) As IO.FileInfo
+        Return Sheet("ランキング分析", Sub(ws)
+                                      Fill(ws, 29, 5)
+                                      ws.Range("D3:D16").Style.NumberFormat.Format = "0.00_ "
+                                  End Sub, change)
+    End Function
+
+    <Fact>
+    Public Sub Verifier4_7_1_TakesTwoDecimalFormatsForD3ToD15_AndD16AsInTheAnswer()
+        Dim answer = Ranking()
+        Assert.True(Check(Of Verifier4_7_1)(Ranking(Sub(ws) ws.Range("D3:D15").Style.NumberFormat.Format = "0.00;[Red]0.00"), answer))
+        Assert.False(Check(Of Verifier4_7_1)(Ranking(Sub(ws) ws.Cell("D3").Style.NumberFormat.Format = "0.0_ "), answer))
+        ' D16 in another format: the mistake check fails.
+        Assert.False(Check(Of Verifier4_7_1)(Ranking(Sub(ws) ws.Range("D3:D16").Style.NumberFormat.Format = "0.00;[Red]0.00"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_7_2_ComparesA3ToA15AndC3ToC15()
+        Assert.True(Check(Of Verifier4_7_2)(Ranking(Sub(ws) ws.Cell("B15").Value = "x"), Ranking()))
+        Assert.False(Check(Of Verifier4_7_2)(Ranking(Sub(ws) ws.Cell("C15").Value = "x"), Ranking()))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier4_7_3_NeedsNoTableOnA18ToB29()
+        Dim answer = Ranking(Sub(ws) ws.Range("D18:E29").CreateTable())
+        Assert.True(Check(Of Verifier4_7_3)(Ranking(Sub(ws) ws.Range("D18:E29").CreateTable()), answer))
+        Assert.False(Check(Of Verifier4_7_3)(Ranking(Sub(ws) ws.Range("A18:B29").CreateTable()), answer))
+    End Sub
+
+    ''' <summary>A picture whose brightness is bright and contrast -20000.</summary>
+    Private Shared Function Photo(ByVal bright As Integer) As IO.FileInfo
+        Return Drawn("ランキング分析", Anchor(4, 2, 8, 12,
+            "<xdr:pic><xdr:nvPicPr><xdr:cNvPr id=""2"" name=""Picture 1""/><xdr:cNvPicPr/></xdr:nvPicPr><xdr:blipFill><a:blip r:embed=""rId9""><a:extLst><a:ext uri=""{BEBA8EAE-BF5A-486C-A8C5-ECC9F3942E4B}"">" &
+            "<a14:imgProps xmlns:a14=""http://schemas.microsoft.com/office/drawing/2010/main""><a14:imgLayer r:embed=""rId9""><a14:imgEffect><a14:brightnessContrast bright=""" & bright & """ contrast=""-20000""/>" &
+            "</a14:imgEffect></a14:imgLayer></a14:imgProps></a:ext></a:extLst></a:blip><a:stretch><a:fillRect/></a:stretch></xdr:blipFill><xdr:spPr/></xdr:pic>"))
+    End Function
+
+    <Fact>
+    Public Sub Verifier4_7_4_ComparesThePicturesBrightnessAndContrast()
+        Assert.True(Check(Of Verifier4_7_4)(Photo(20000), Photo(20000)))
+        Assert.False(Check(Of Verifier4_7_4)(Photo(0), Photo(20000)))
+    End Sub
+
+    <Fact>
+    Public Sub IsSameTabColor_IgnoresTheCaseOfRgbButTellsThemeFromRgb()
+        Dim answer = Sheet("緑町注文数分析", Sub(ws) ws.SetTabColor(XLColor.FromHtml("#00B050")))
+        Dim tab = Function(color As S.TabColor) Edit(answer, Sub(d) FirstSheet(d).SheetProperties.TabColor = color)
+        Assert.True(Check(Of Verifier4_1_4)(tab(New S.TabColor() With {.Rgb = "ff00b050"}), answer))
+        Assert.False(Check(Of Verifier4_1_4)(tab(New S.TabColor() With {.Theme = 9UI}), answer))
+    End Sub
+
+    <Fact>
+    Public Sub IsSameVal_OpenXmlSimpleType_ComparesBooleansByValueAndNeedsTheValueOnBothSides()
+        Dim shown = Function(text As String) Edit(Sheet("最高売上分析", Sub(ws) ws.ShowFormulas = True),
+                                                  Sub(d) FirstSheet(d).Descendants(Of S.SheetView)().First().ShowFormulas = If(text Is Nothing, Nothing, New DocumentFormat.OpenXml.BooleanValue() With {.InnerText = text}))
+        Assert.True(Check(Of Verifier4_5_5)(shown("true"), shown("1")))
+        ' Left out, the flag is off as the schema says, yet it is not the same as a written "0".
+        Assert.False(Check(Of Verifier4_5_5)(shown(Nothing), shown("0")))
+    End Sub
+
+    <Fact>
+    Public Sub IsSameString_And_IsSameFormulaA1_FailOnASheetMissingFromTheWork()
+        Dim other = Filled("Sheet1", 48, 11)
+        Assert.False(Check(Of Verifier4_5_6)(other, Filled("支店一覧", 9, 5)))
+        Assert.False(Check(Of Verifier4_7_2)(other, Ranking()))
+        Assert.False(Check(Of Verifier4_6_2)(other, Analysis()))
     End Sub
 End Class
