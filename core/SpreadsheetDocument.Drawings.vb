@@ -47,9 +47,15 @@ Partial Public Class SpreadsheetDocument
     ''' <summary>
     ''' The sheet's two-cell anchors in drawing order. With includeAlternateContent False, only the
     ''' drawing's own children: not those that Excel wraps in mc:AlternateContent (form controls,
-    ''' slicers and the like).
+    ''' slicers and the like). A chart sheet's chart sits in an absolute anchor, as Excel writes it:
+    ''' it comes first, as a two-cell anchor around the same object (without from and to).
     ''' </summary>
     Public Function GetTwoCellAncor(ByVal sheetIndex As Integer, Optional ByVal includeAlternateContent As Boolean = True) As List(Of Xdr.TwoCellAnchor)
+        If TypeOf GetSheetRootElement(sheetIndex) Is Chartsheet Then
+            Return GetDrawingElements(Of Xdr.AbsoluteAnchor)(sheetIndex).
+                Select(Function(a) New Xdr.TwoCellAnchor(a.ChildElements.Where(Function(e) Not (TypeOf e Is Xdr.Position OrElse TypeOf e Is Xdr.Extent)).Select(Function(e) e.CloneNode(True)))).
+                Concat(GetDrawingElements(Of Xdr.TwoCellAnchor)(sheetIndex)).ToList()
+        End If
         If includeAlternateContent Then Return GetDrawingElements(Of Xdr.TwoCellAnchor)(sheetIndex)
         Dim drawing As Xdr.WorksheetDrawing = GetDrawingsPart(sheetIndex)?.WorksheetDrawing
         If drawing Is Nothing Then Return New List(Of Xdr.TwoCellAnchor)

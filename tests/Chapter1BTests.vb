@@ -1,0 +1,138 @@
+Imports ClosedXML.Excel
+Imports DocumentFormat.OpenXml.Packaging
+Imports DocumentFormat.OpenXml.Spreadsheet
+Imports Xunit
+Imports Zalrovan.Mos.Excel2016
+Imports Core = Zalrovan.Mos.Mos2016.Core
+
+Public Class Chapter1BTests
+
+    Private Const Ns As String = "xmlns=""http://schemas.openxmlformats.org/spreadsheetml/2006/main"" xmlns:r=""http://schemas.openxmlformats.org/officeDocument/2006/relationships"""
+
+    ''' <summary>
+    ''' The workbook of tasks 1-5: the sheet 移動店舗売上集計 with the table A2:C14 (filter and sort
+    ''' given as XML) and the chart sheet 売上集計, which holds pageXml (page setup, header and footer)
+    ''' and, as Excel writes it, an absolutely anchored chart whose cNvPr has frameAttributes. With
+    ''' textColor, the chart holds a text box whose run has that colour.
+    ''' </summary>
+    Private Shared Function SalesBook(Optional pageXml As String = "", Optional frameAttributes As String = "", Optional textColor As String = Nothing, Optional filterXml As String = "") As IO.FileInfo
+        Dim file = Book(Sub(wb)
+                            Dim ws = wb.AddWorksheet("移動店舗売上集計")
+                            ws.Cell("A2").InsertTable(Enumerable.Range(3, 12).Select(Function(i) New With {.店舗名 = "店" & i, .店舗種類 = If(i Mod 2 = 0, "移動", "固定"), .売上 = i * 100}))
+                        End Sub)
+        Return Edit(file, Sub(d)
+                              Dim table = d.WorkbookPart.WorksheetParts.First().TableDefinitionParts.First().Table
+                              If filterXml <> "" Then table.AutoFilter = New AutoFilter("<autoFilter " & Ns & " ref=""A2:C14"">" & filterXml & "</autoFilter>")
+                              Dim chart = AddChartSheet(d, pageXml, ChartFrame("{chart}").Replace("name=""Chart 1""", "name=""Chart 1"" " & frameAttributes))
+                              If textColor Is Nothing Then Return
+                              chart.AddNewPart(Of ChartDrawingPart)().UserShapes = New DocumentFormat.OpenXml.Drawing.Charts.UserShapes(
+                                  "<c:userShapes xmlns:c=""http://schemas.openxmlformats.org/drawingml/2006/chart"" xmlns:cdr=""http://schemas.openxmlformats.org/drawingml/2006/chartDrawing"" xmlns:a=""http://schemas.openxmlformats.org/drawingml/2006/main"">" &
+                                  "<cdr:relSizeAnchor><cdr:from><cdr:x>0.1</cdr:x><cdr:y>0.1</cdr:y></cdr:from><cdr:to><cdr:x>0.3</cdr:x><cdr:y>0.2</cdr:y></cdr:to>" &
+                                  "<cdr:sp macro="""" textlink=""""><cdr:nvSpPr><cdr:cNvPr id=""2"" name=""テキスト ボックス 1""/><cdr:cNvSpPr txBox=""1""/></cdr:nvSpPr><cdr:spPr/>" &
+                                  "<cdr:txBody><a:bodyPr/><a:p><a:r><a:rPr lang=""ja-JP""><a:solidFill><a:srgbClr val=""" & textColor & """/></a:solidFill></a:rPr><a:t>移動店舗</a:t></a:r></a:p></cdr:txBody></cdr:sp></cdr:relSizeAnchor></c:userShapes>")
+                          End Sub)
+    End Function
+
+    ''' <summary>Adds the chart sheet 売上集計 with a chart in an absolute anchor around this frame ("{chart}" its id); gives the chart part.</summary>
+    Private Shared Function AddChartSheet(d As DocumentFormat.OpenXml.Packaging.SpreadsheetDocument, pageXml As String, frame As String) As ChartPart
+        Dim sheetPart = d.WorkbookPart.AddNewPart(Of ChartsheetPart)()
+        Dim drawings = sheetPart.AddNewPart(Of DrawingsPart)()
+        Dim chart = drawings.AddNewPart(Of ChartPart)()
+        chart.ChartSpace = New DocumentFormat.OpenXml.Drawing.Charts.ChartSpace(
+            "<c:chartSpace xmlns:c=""http://schemas.openxmlformats.org/drawingml/2006/chart""><c:chart><c:plotArea><c:layout/></c:plotArea></c:chart></c:chartSpace>")
+        drawings.WorksheetDrawing = New DocumentFormat.OpenXml.Drawing.Spreadsheet.WorksheetDrawing(
+            "<xdr:wsDr xmlns:xdr=""http://schemas.openxmlformats.org/drawingml/2006/spreadsheetDrawing"" xmlns:a=""http://schemas.openxmlformats.org/drawingml/2006/main"" xmlns:c=""http://schemas.openxmlformats.org/drawingml/2006/chart"" xmlns:r=""http://schemas.openxmlformats.org/officeDocument/2006/relationships"">" &
+            "<xdr:absoluteAnchor><xdr:pos x=""0"" y=""0""/><xdr:ext cx=""8666692"" cy=""6299200""/>" & frame.Replace("{chart}", drawings.GetIdOfPart(chart)) & "<xdr:clientData/></xdr:absoluteAnchor></xdr:wsDr>")
+        sheetPart.Chartsheet = New Chartsheet("<chartsheet " & Ns & "><sheetViews><sheetView workbookViewId=""0""/></sheetViews>" & pageXml &
+                                              "<drawing r:id=""" & sheetPart.GetIdOfPart(drawings) & """/></chartsheet>")
+        Dim sheets = d.WorkbookPart.Workbook.Sheets
+        sheets.Append(New Sheet With {.Name = "売上集計", .SheetId = CUInt(sheets.Count() + 1), .Id = d.WorkbookPart.GetIdOfPart(sheetPart)})
+        Return chart
+    End Function
+
+    <Fact>
+    Public Sub Verifier1_5_1_WantsTheThemeIon()
+        Dim theme = Function(name As String) Edit(Book(Sub(wb) wb.AddWorksheet("Sheet1")), Sub(d) d.WorkbookPart.ThemePart.Theme.Name = name)
+        Dim answer = theme("イオン")
+        Assert.True(Check(Of Verifier1_5_1)(theme("イオン"), answer))
+        Assert.False(Check(Of Verifier1_5_1)(theme("Office Theme"), answer))
+    End Sub
+
+    ''' <summary>The four sheets of the task, those named in hidden hidden.</summary>
+    Private Shared Function SheetsBook(ParamArray hidden As String()) As IO.FileInfo
+        Return Book(Sub(wb)
+                        For Each name In {"売上集計", "5月の売上", "6月の売上", "移動店舗売上集計"}
+                            wb.AddWorksheet(name).Visibility = If(hidden.Contains(name), XLWorksheetVisibility.Hidden, XLWorksheetVisibility.Visible)
+                        Next
+                    End Sub)
+    End Function
+
+    <Fact>
+    Public Sub Verifier1_5_2_WantsTheMonthSheetsHiddenAndTheSummariesShown()
+        Dim answer = SheetsBook("5月の売上", "6月の売上")
+        Assert.True(Check(Of Verifier1_5_2)(SheetsBook("5月の売上", "6月の売上"), answer))
+        Assert.False(Check(Of Verifier1_5_2)(SheetsBook("5月の売上"), answer))
+        Assert.False(Check(Of Verifier1_5_2)(SheetsBook("5月の売上", "6月の売上", "売上集計"), answer))
+    End Sub
+
+    Private Const StoreFilter As String = "<filterColumn colId=""1""><filters><filter val=""移動""/></filters></filterColumn>"
+
+    Private Shared Function SortedBy(key As String) As String
+        Return "<sortState ref=""A3:C14""><sortCondition descending=""1"" ref=""" & key & """/></sortState>"
+    End Function
+
+    <Fact>
+    Public Sub Verifier1_5_3_ComparesTheStoreTypeFilterAndTheSort()
+        Dim answer = SalesBook(filterXml:=StoreFilter & SortedBy("C3:C14"))
+        ' A filter on another column is not compared, and a sort key anywhere in column C is the same.
+        Dim otherFilter = "<filterColumn colId=""0""><filters><filter val=""店""/></filters></filterColumn>"
+        Assert.True(Check(Of Verifier1_5_3)(SalesBook(filterXml:=otherFilter & StoreFilter & SortedBy("C7")), answer))
+        Assert.False(Check(Of Verifier1_5_3)(SalesBook(filterXml:=StoreFilter & SortedBy("B3:B14")), answer))
+        Assert.False(Check(Of Verifier1_5_3)(SalesBook(filterXml:=SortedBy("C3:C14")), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier1_5_4_ComparesTheChartTextBoxAndItsColour()
+        Dim answer = SalesBook(textColor:="FF0000")
+        Assert.True(Check(Of Verifier1_5_4)(SalesBook(textColor:="FF0000"), answer))
+        Assert.False(Check(Of Verifier1_5_4)(SalesBook(textColor:="0000FF"), answer))
+        Assert.False(Check(Of Verifier1_5_4)(SalesBook(), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier1_5_5_ComparesTheChartSheetFooter()
+        Dim answer = SalesBook("<headerFooter><oddFooter>&amp;C&amp;P</oddFooter></headerFooter>")
+        Assert.True(Check(Of Verifier1_5_5)(SalesBook("<headerFooter><oddFooter>&amp;C&amp;P</oddFooter></headerFooter>"), answer))
+        Assert.False(Check(Of Verifier1_5_5)(SalesBook("<headerFooter><oddFooter>&amp;R&amp;P</oddFooter></headerFooter>"), answer))
+        ' No headerFooter element reads as empty texts.
+        Assert.True(Check(Of Verifier1_5_5)(SalesBook(), SalesBook("<headerFooter/>")))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier1_5_6_ComparesTheChartSheetOrientation()
+        Dim landscape = "<pageSetup paperSize=""9"" orientation=""landscape""/>"
+        Dim answer = SalesBook(landscape)
+        Assert.True(Check(Of Verifier1_5_6)(SalesBook(landscape), answer))
+        Assert.False(Check(Of Verifier1_5_6)(SalesBook("<pageSetup paperSize=""9"" orientation=""portrait""/>"), answer))
+        ' No page setup prints in portrait.
+        Assert.True(Check(Of Verifier1_5_6)(SalesBook(), SalesBook("<pageSetup orientation=""portrait""/>")))
+    End Sub
+
+    ''' <summary>The sales workbook whose chart and table carry these alternative texts.</summary>
+    Private Shared Function AltTextBook(frameAttributes As String, tableAltText As String) As IO.FileInfo
+        Return Edit(SalesBook(frameAttributes:=frameAttributes),
+                    Sub(d) d.WorkbookPart.WorksheetParts.First(Function(p) p.TableDefinitionParts.Any()).TableDefinitionParts.First().Table.Append(New TableExtensionList(
+                        "<extLst " & Ns & "><ext uri=""{504A1905-F514-4f6f-8877-14C23A59335A}"" xmlns:x14=""http://schemas.microsoft.com/office/spreadsheetml/2009/9/main""><x14:table altText=""" & tableAltText & """/></ext></extLst>")))
+    End Function
+
+    <Fact>
+    Public Sub Verifier1_5_7_ComparesTheAlternativeTextsOfChartAndTable()
+        Dim answer = AltTextBook("title=""売上グラフ""", "移動店舗")
+        Assert.True(Check(Of Verifier1_5_7)(AltTextBook("title=""売上グラフ""", "移動店舗"), answer))
+        ' The chart's text may stand in its description instead, but not in both.
+        Assert.True(Check(Of Verifier1_5_7)(AltTextBook("descr=""売上グラフ""", "移動店舗"), answer))
+        Assert.False(Check(Of Verifier1_5_7)(AltTextBook("title=""売上グラフ"" descr=""売上グラフ""", "移動店舗"), answer))
+        Assert.False(Check(Of Verifier1_5_7)(AltTextBook("title=""グラフ""", "移動店舗"), answer))
+        Assert.False(Check(Of Verifier1_5_7)(AltTextBook("title=""売上グラフ""", "店舗"), answer))
+    End Sub
+End Class
