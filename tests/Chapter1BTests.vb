@@ -135,4 +135,130 @@ Public Class Chapter1BTests
         Assert.False(Check(Of Verifier1_5_7)(AltTextBook("title=""グラフ""", "移動店舗"), answer))
         Assert.False(Check(Of Verifier1_5_7)(AltTextBook("title=""売上グラフ""", "店舗"), answer))
     End Sub
+
+    ''' <summary>The sheet 利用記録 with this formula (its row as {0}) in the column from row 6 to lastRow.</summary>
+    Private Shared Function UsageBook(column As String, lastRow As Integer, formula As String) As IO.FileInfo
+        Return Book(Sub(wb)
+                        Dim ws = wb.AddWorksheet("利用記録")
+                        For row = 6 To lastRow
+                            ws.Cell(column & row).FormulaA1 = String.Format(formula, row)
+                        Next
+                    End Sub)
+    End Function
+
+    Private Const IfFormula As String = "IF(G{0}=""あり"",$H$3*F{0}*0.9,$H$3*F{0})"
+
+    <Fact>
+    Public Sub Verifier1_6_1_AcceptsTheIfFormulaInAnyListedOrder()
+        Dim answer = UsageBook("H", 36, IfFormula)
+        Assert.True(Check(Of Verifier1_6_1)(UsageBook("H", 36, "IF(G{0}=""あり"",0.9*F{0}*$H$3,F{0}*$H$3)"), answer))
+        Assert.False(Check(Of Verifier1_6_1)(UsageBook("H", 36, "IF(G{0}=""あり"",H3*F{0}*0.9,H3*F{0})"), answer))
+        Assert.False(Check(Of Verifier1_6_1)(UsageBook("H", 35, IfFormula), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier1_6_2_AcceptsLeftWithOrWithoutItsCount()
+        Dim answer = UsageBook("I", 36, "LEFT(B{0})")
+        Assert.True(Check(Of Verifier1_6_2)(UsageBook("I", 36, "LEFT(B{0},1)"), answer))
+        Assert.False(Check(Of Verifier1_6_2)(UsageBook("I", 36, "MID(B{0},1,1)"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier1_6_3_WantsCountIfOverTheName()
+        Dim answer = UsageBook("L", 7, "COUNTIF(性別,K{0})")
+        Assert.True(Check(Of Verifier1_6_3)(UsageBook("L", 7, "COUNTIF(性別,K{0})"), answer))
+        Assert.False(Check(Of Verifier1_6_3)(UsageBook("L", 7, "COUNTIF($C$6:$C$36,K{0})"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier1_6_4_WantsAverageIfInRowsSixAndSevenOnly()
+        Dim answer = UsageBook("M", 7, "AVERAGEIF(性別,K{0},利用時間)")
+        Assert.True(Check(Of Verifier1_6_4)(UsageBook("M", 7, "AVERAGEIF(性別,K{0},利用時間)"), answer))
+        ' Row 8 stays as in the answer.
+        Assert.False(Check(Of Verifier1_6_4)(UsageBook("M", 8, "AVERAGEIF(性別,K{0},利用時間)"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier1_6_5_ComparesOnlyTheNumberFormatOfM6AndM7()
+        Dim formatted = Function(format As String, bold As Boolean) Book(Sub(wb)
+                                                                              Dim cells = wb.AddWorksheet("利用記録").Range("M6:M7")
+                                                                              cells.Value = 1.5
+                                                                              cells.Style.NumberFormat.Format = format
+                                                                              cells.Style.Font.Bold = bold
+                                                                          End Sub)
+        Dim answer = formatted("0.00_);[Red]\(0.00\)", False)
+        ' Any format of the list stands for another, and the font is not compared.
+        Assert.True(Check(Of Verifier1_6_5)(formatted("0.00;[Red]0.00", True), answer))
+        Assert.False(Check(Of Verifier1_6_5)(formatted("0.0", False), answer))
+    End Sub
+
+    Private Const SaleFormula As String = "セール商品一覧[[#This Row],[定価]]*(1-セール商品一覧[[#This Row],[割引率]])"
+
+    ''' <summary>
+    ''' The sheet セール商品リスト with the table セール商品一覧 over A4:H26, whose 定価 and セール価格
+    ''' columns (F, H) have the column format "#,##0", 割引率 (G) the percent format given, and
+    ''' セール価格 the calculated formula given; change changes the sheet first.
+    ''' </summary>
+    Private Shared Function SaleBook(Optional percent As String = "0%", Optional formula As String = SaleFormula, Optional change As Action(Of IXLWorksheet) = Nothing) As IO.FileInfo
+        Dim file = Book(Sub(wb)
+                            Dim ws = wb.AddWorksheet("セール商品リスト")
+                            Dim names = {"番号", "商品名", "分類", "色", "在庫", "定価", "割引率", "セール価格"}
+                            For column = 1 To 8
+                                ws.Cell(4, column).Value = names(column - 1)
+                            Next
+                            For row = 5 To 26
+                                ws.Cell(row, 1).Value = row
+                                ws.Cell(row, 4).Value = If(row Mod 2 = 0, "ブラウン", "白")
+                                ws.Cell(row, 6).Value = row * 100
+                                ws.Cell(row, 7).Value = 0.2
+                            Next
+                            ws.Range("A4:H26").CreateTable("セール商品一覧")
+                            ws.Range("J4:K6").Value = "割引"
+                            change?.Invoke(ws)
+                        End Sub)
+        Return Edit(file, Sub(d)
+                              Dim styles = d.WorkbookPart.WorkbookStylesPart.Stylesheet
+                              If styles.DifferentialFormats Is Nothing Then styles.DifferentialFormats = New DifferentialFormats()
+                              Dim first = CUInt(styles.DifferentialFormats.ChildElements.Count)
+                              For Each code In {"#,##0", percent}
+                                  styles.DifferentialFormats.Append(New DifferentialFormat(New NumberingFormat With {.NumberFormatId = 200UI, .FormatCode = code}))
+                              Next
+                              Dim columns = d.WorkbookPart.WorksheetParts.First().TableDefinitionParts.First().Table.TableColumns.Elements(Of TableColumn)().ToList()
+                              columns(5).DataFormatId = first
+                              columns(6).DataFormatId = first + 1UI
+                              columns(7).DataFormatId = first
+                              columns(7).CalculatedColumnFormula = New CalculatedColumnFormula(formula)
+                          End Sub)
+    End Function
+
+    <Fact>
+    Public Sub Verifier1_7_1_ComparesTheTextsOfA1ToJ26()
+        Dim answer = SaleBook()
+        Assert.True(Check(Of Verifier1_7_1)(SaleBook(), answer))
+        Assert.False(Check(Of Verifier1_7_1)(SaleBook(change:=Sub(ws) ws.Cell("D6").Value = "モカ"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier1_7_2_ComparesTheTextsAndStylesOfJ4ToK6()
+        Dim filled As Action(Of IXLWorksheet) = Sub(ws) ws.Range("J4:K6").Style.Fill.BackgroundColor = XLColor.Yellow
+        Dim answer = SaleBook(change:=filled)
+        Assert.True(Check(Of Verifier1_7_2)(SaleBook(change:=filled), answer))
+        Assert.False(Check(Of Verifier1_7_2)(SaleBook(), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier1_7_3_ComparesTheCalculatedColumn()
+        Dim answer = SaleBook()
+        Assert.True(Check(Of Verifier1_7_3)(SaleBook(formula:="(1-セール商品一覧[[#This Row],[割引率]])*セール商品一覧[[#This Row],[定価]]"), answer))
+        Assert.False(Check(Of Verifier1_7_3)(SaleBook(formula:="セール商品一覧[[#This Row],[定価]]*0.8"), answer))
+    End Sub
+
+    <Fact>
+    Public Sub Verifier1_7_4_ComparesTheColumnFormatsAndKeepsTheHeaderStyles()
+        Dim answer = SaleBook()
+        Assert.True(Check(Of Verifier1_7_4)(SaleBook(), answer))
+        Assert.False(Check(Of Verifier1_7_4)(SaleBook(percent:="0.0%"), answer))
+        ' The formats are right but the header G4 was restyled.
+        Assert.False(Check(Of Verifier1_7_4)(SaleBook(change:=Sub(ws) ws.Cell("G4").Style.Font.Italic = True), answer))
+    End Sub
 End Class
