@@ -17,20 +17,20 @@ Public Class Chapter1BTests
     ''' </summary>
     Private Shared Function SalesBook(Optional pageXml As String = "", Optional frameAttributes As String = "", Optional textColor As String = Nothing, Optional filterXml As String = "") As IO.FileInfo
         Dim file = Book(Sub(wb)
-                            Dim ws = wb.AddWorksheet("移動店舗売上集計")
-                            ws.Cell("A2").InsertTable(Enumerable.Range(3, 12).Select(Function(i) New With {.店舗名 = "店" & i, .店舗種類 = If(i Mod 2 = 0, "移動", "固定"), .売上 = i * 100}))
-                        End Sub)
+            Dim ws = wb.AddWorksheet("移動店舗売上集計")
+            ws.Cell("A2").InsertTable(Enumerable.Range(3, 12).Select(Function(i) New With {.店舗名 = "店" & i, .店舗種類 = If(i Mod 2 = 0, "移動", "固定"), .売上 = i * 100}))
+        End Sub)
         Return Edit(file, Sub(d)
-                              Dim table = d.WorkbookPart.WorksheetParts.First().TableDefinitionParts.First().Table
-                              If filterXml <> "" Then table.AutoFilter = New AutoFilter("<autoFilter " & Ns & " ref=""A2:C14"">" & filterXml & "</autoFilter>")
-                              Dim chart = AddChartSheet(d, pageXml, ChartFrame("{chart}").Replace("name=""Chart 1""", "name=""Chart 1"" " & frameAttributes))
-                              If textColor Is Nothing Then Return
-                              chart.AddNewPart(Of ChartDrawingPart)().UserShapes = New DocumentFormat.OpenXml.Drawing.Charts.UserShapes(
-                                  "<c:userShapes xmlns:c=""http://schemas.openxmlformats.org/drawingml/2006/chart"" xmlns:cdr=""http://schemas.openxmlformats.org/drawingml/2006/chartDrawing"" xmlns:a=""http://schemas.openxmlformats.org/drawingml/2006/main"">" &
-                                  "<cdr:relSizeAnchor><cdr:from><cdr:x>0.1</cdr:x><cdr:y>0.1</cdr:y></cdr:from><cdr:to><cdr:x>0.3</cdr:x><cdr:y>0.2</cdr:y></cdr:to>" &
-                                  "<cdr:sp macro="""" textlink=""""><cdr:nvSpPr><cdr:cNvPr id=""2"" name=""テキスト ボックス 1""/><cdr:cNvSpPr txBox=""1""/></cdr:nvSpPr><cdr:spPr/>" &
-                                  "<cdr:txBody><a:bodyPr/><a:p><a:r><a:rPr lang=""ja-JP""><a:solidFill><a:srgbClr val=""" & textColor & """/></a:solidFill></a:rPr><a:t>移動店舗</a:t></a:r></a:p></cdr:txBody></cdr:sp></cdr:relSizeAnchor></c:userShapes>")
-                          End Sub)
+            Dim table = d.WorkbookPart.WorksheetParts.First().TableDefinitionParts.First().Table
+            If filterXml <> "" Then table.AutoFilter = New AutoFilter("<autoFilter " & Ns & " ref=""A2:C14"">" & filterXml & "</autoFilter>")
+            Dim chart = AddChartSheet(d, pageXml, ChartFrame("{chart}").Replace("name=""Chart 1""", "name=""Chart 1"" " & frameAttributes))
+            If textColor Is Nothing Then Return
+            chart.AddNewPart(Of ChartDrawingPart)().UserShapes = New DocumentFormat.OpenXml.Drawing.Charts.UserShapes(
+                "<c:userShapes xmlns:c=""http://schemas.openxmlformats.org/drawingml/2006/chart"" xmlns:cdr=""http://schemas.openxmlformats.org/drawingml/2006/chartDrawing"" xmlns:a=""http://schemas.openxmlformats.org/drawingml/2006/main"">" &
+                "<cdr:relSizeAnchor><cdr:from><cdr:x>0.1</cdr:x><cdr:y>0.1</cdr:y></cdr:from><cdr:to><cdr:x>0.3</cdr:x><cdr:y>0.2</cdr:y></cdr:to>" &
+                "<cdr:sp macro="""" textlink=""""><cdr:nvSpPr><cdr:cNvPr id=""2"" name=""テキスト ボックス 1""/><cdr:cNvSpPr txBox=""1""/></cdr:nvSpPr><cdr:spPr/>" &
+                "<cdr:txBody><a:bodyPr/><a:p><a:r><a:rPr lang=""ja-JP""><a:solidFill><a:srgbClr val=""" & textColor & """/></a:solidFill></a:rPr><a:t>移動店舗</a:t></a:r></a:p></cdr:txBody></cdr:sp></cdr:relSizeAnchor></c:userShapes>")
+        End Sub)
     End Function
 
     ''' <summary>Adds the chart sheet 売上集計 with a chart in an absolute anchor around this frame ("{chart}" its id); gives the chart part.</summary>
@@ -61,10 +61,10 @@ Public Class Chapter1BTests
     ''' <summary>The four sheets of the task, those named in hidden hidden.</summary>
     Private Shared Function SheetsBook(ParamArray hidden As String()) As IO.FileInfo
         Return Book(Sub(wb)
-                        For Each name In {"売上集計", "5月の売上", "6月の売上", "移動店舗売上集計"}
-                            wb.AddWorksheet(name).Visibility = If(hidden.Contains(name), XLWorksheetVisibility.Hidden, XLWorksheetVisibility.Visible)
-                        Next
-                    End Sub)
+            For Each name In {"売上集計", "5月の売上", "6月の売上", "移動店舗売上集計"}
+                wb.AddWorksheet(name).Visibility = If(hidden.Contains(name), XLWorksheetVisibility.Hidden, XLWorksheetVisibility.Visible)
+            Next
+        End Sub)
     End Function
 
     <Fact>
@@ -139,11 +139,11 @@ Public Class Chapter1BTests
     ''' <summary>The sheet 利用記録 with this formula (its row as {0}) in the column from row 6 to lastRow.</summary>
     Private Shared Function UsageBook(column As String, lastRow As Integer, formula As String) As IO.FileInfo
         Return Book(Sub(wb)
-                        Dim ws = wb.AddWorksheet("利用記録")
-                        For row = 6 To lastRow
-                            ws.Cell(column & row).FormulaA1 = String.Format(formula, row)
-                        Next
-                    End Sub)
+            Dim ws = wb.AddWorksheet("利用記録")
+            For row = 6 To lastRow
+                ws.Cell(column & row).FormulaA1 = String.Format(formula, row)
+            Next
+        End Sub)
     End Function
 
     Private Const IfFormula As String = "IF(G{0}=""あり"",$H$3*F{0}*0.9,$H$3*F{0})"
@@ -181,11 +181,11 @@ Public Class Chapter1BTests
     <Fact>
     Public Sub Verifier1_6_5_ComparesOnlyTheNumberFormatOfM6AndM7()
         Dim formatted = Function(format As String, bold As Boolean) Book(Sub(wb)
-                                                                              Dim cells = wb.AddWorksheet("利用記録").Range("M6:M7")
-                                                                              cells.Value = 1.5
-                                                                              cells.Style.NumberFormat.Format = format
-                                                                              cells.Style.Font.Bold = bold
-                                                                          End Sub)
+            Dim cells = wb.AddWorksheet("利用記録").Range("M6:M7")
+            cells.Value = 1.5
+            cells.Style.NumberFormat.Format = format
+            cells.Style.Font.Bold = bold
+        End Sub)
         Dim answer = formatted("0.00_);[Red]\(0.00\)", False)
         ' Any format of the list stands for another, and the font is not compared.
         Assert.True(Check(Of Verifier1_6_5)(formatted("0.00;[Red]0.00", True), answer))
@@ -201,34 +201,34 @@ Public Class Chapter1BTests
     ''' </summary>
     Private Shared Function SaleBook(Optional percent As String = "0%", Optional formula As String = SaleFormula, Optional change As Action(Of IXLWorksheet) = Nothing) As IO.FileInfo
         Dim file = Book(Sub(wb)
-                            Dim ws = wb.AddWorksheet("セール商品リスト")
-                            Dim names = {"番号", "商品名", "分類", "色", "在庫", "定価", "割引率", "セール価格"}
-                            For column = 1 To 8
-                                ws.Cell(4, column).Value = names(column - 1)
-                            Next
-                            For row = 5 To 26
-                                ws.Cell(row, 1).Value = row
-                                ws.Cell(row, 4).Value = If(row Mod 2 = 0, "ブラウン", "白")
-                                ws.Cell(row, 6).Value = row * 100
-                                ws.Cell(row, 7).Value = 0.2
-                            Next
-                            ws.Range("A4:H26").CreateTable("セール商品一覧")
-                            ws.Range("J4:K6").Value = "割引"
-                            change?.Invoke(ws)
-                        End Sub)
+            Dim ws = wb.AddWorksheet("セール商品リスト")
+            Dim names = {"番号", "商品名", "分類", "色", "在庫", "定価", "割引率", "セール価格"}
+            For column = 1 To 8
+                ws.Cell(4, column).Value = names(column - 1)
+            Next
+            For row = 5 To 26
+                ws.Cell(row, 1).Value = row
+                ws.Cell(row, 4).Value = If(row Mod 2 = 0, "ブラウン", "白")
+                ws.Cell(row, 6).Value = row * 100
+                ws.Cell(row, 7).Value = 0.2
+            Next
+            ws.Range("A4:H26").CreateTable("セール商品一覧")
+            ws.Range("J4:K6").Value = "割引"
+            change?.Invoke(ws)
+        End Sub)
         Return Edit(file, Sub(d)
-                              Dim styles = d.WorkbookPart.WorkbookStylesPart.Stylesheet
-                              If styles.DifferentialFormats Is Nothing Then styles.DifferentialFormats = New DifferentialFormats()
-                              Dim first = CUInt(styles.DifferentialFormats.ChildElements.Count)
-                              For Each code In {"#,##0", percent}
-                                  styles.DifferentialFormats.Append(New DifferentialFormat(New NumberingFormat With {.NumberFormatId = 200UI, .FormatCode = code}))
-                              Next
-                              Dim columns = d.WorkbookPart.WorksheetParts.First().TableDefinitionParts.First().Table.TableColumns.Elements(Of TableColumn)().ToList()
-                              columns(5).DataFormatId = first
-                              columns(6).DataFormatId = first + 1UI
-                              columns(7).DataFormatId = first
-                              columns(7).CalculatedColumnFormula = New CalculatedColumnFormula(formula)
-                          End Sub)
+            Dim styles = d.WorkbookPart.WorkbookStylesPart.Stylesheet
+            If styles.DifferentialFormats Is Nothing Then styles.DifferentialFormats = New DifferentialFormats()
+            Dim first = CUInt(styles.DifferentialFormats.ChildElements.Count)
+            For Each code In {"#,##0", percent}
+                styles.DifferentialFormats.Append(New DifferentialFormat(New NumberingFormat With {.NumberFormatId = 200UI, .FormatCode = code}))
+            Next
+            Dim columns = d.WorkbookPart.WorksheetParts.First().TableDefinitionParts.First().Table.TableColumns.Elements(Of TableColumn)().ToList()
+            columns(5).DataFormatId = first
+            columns(6).DataFormatId = first + 1UI
+            columns(7).DataFormatId = first
+            columns(7).CalculatedColumnFormula = New CalculatedColumnFormula(formula)
+        End Sub)
     End Function
 
     <Fact>
@@ -260,5 +260,59 @@ Public Class Chapter1BTests
         Assert.False(Check(Of Verifier1_7_4)(SaleBook(percent:="0.0%"), answer))
         ' The formats are right but the header G4 was restyled.
         Assert.False(Check(Of Verifier1_7_4)(SaleBook(change:=Sub(ws) ws.Cell("G4").Style.Font.Italic = True), answer))
+    End Sub
+
+    ' The rules of the Core members that these checkers rest on.
+
+    <Fact>
+    Public Sub SpreadsheetDocument_IsVisibleSheet_TakesHiddenVeryHiddenAndMissingSheetsAsNotShown()
+        Dim file = Edit(SheetsBook("5月の売上"), Sub(d) d.WorkbookPart.Workbook.Sheets.Elements(Of Sheet)().ElementAt(2).State = SheetStateValues.VeryHidden)
+        Using document As New Core.SpreadsheetDocument(file)
+            Assert.Equal({True, False, False, True, False}, {0, 1, 2, 3, -1}.Select(AddressOf document.IsVisibleSheet))
+        End Using
+    End Sub
+
+    ''' <summary>The worksheets Fit (fitted to one page) and Plain, then the chart sheet 売上集計.</summary>
+    Private Shared Function FitBook() As IO.FileInfo
+        Return Edit(Book(Sub(wb)
+            wb.AddWorksheet("Fit").PageSetup.FitToPages(1, 1)
+            wb.AddWorksheet("Plain")
+        End Sub), Sub(d) AddChartSheet(d, "", ChartFrame("{chart}")))
+    End Function
+
+    <Fact>
+    Public Sub SpreadsheetDocument_IsFitToPage_ReadsWorksheetsAndTakesChartSheetsAsFitted()
+        Using document As New Core.SpreadsheetDocument(FitBook())
+            Assert.Equal({True, False, True}, {0, 1, 2}.Select(AddressOf document.IsFitToPage))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SpreadsheetDocument_GetTwoCellAncor_GivesTheChartOfAChartSheet()
+        Using document As New Core.SpreadsheetDocument(FitBook())
+            Dim anchor = Assert.Single(document.GetTwoCellAncor(2))
+            Assert.Null(anchor.FromMarker)
+            Assert.NotNull(anchor.GetFirstChild(Of DocumentFormat.OpenXml.Drawing.Spreadsheet.GraphicFrame)())
+            Assert.Single(document.GetChartParts(2))
+        End Using
+    End Sub
+
+    ''' <summary>UsageBook's H6:H36 as Excel fills it down: one shared formula, written in H6.</summary>
+    Private Shared Function SharedFormulaBook(formula As String) As IO.FileInfo
+        Return Edit(UsageBook("H", 36, IfFormula), Sub(d)
+            For Each cell In d.WorkbookPart.WorksheetParts.First().Worksheet.Descendants(Of Cell)()
+                Dim first = cell.CellReference.Value = "H6"
+                cell.CellFormula = New CellFormula(If(first, formula, "")) With {.FormulaType = CellFormulaValues.Shared, .SharedIndex = 0UI}
+                If first Then cell.CellFormula.Reference = "H6:H36"
+            Next
+        End Sub)
+    End Function
+
+    <Fact>
+    Public Sub IsSameFormulaA1_ReadsEachCellOfASharedFormula()
+        Dim answer = UsageBook("H", 36, IfFormula)
+        Assert.True(Check(Of Verifier1_6_1)(SharedFormulaBook(String.Format(IfFormula, 6)), answer))
+        ' Without $ the reference to H3 moves down with each row.
+        Assert.False(Check(Of Verifier1_6_1)(SharedFormulaBook("IF(G6=""あり"",H$3*F6*0.9,H3*F6)"), answer))
     End Sub
 End Class
