@@ -10,7 +10,7 @@ Imports X14 = DocumentFormat.OpenXml.Office2010.Excel
 Public Class Chapter1ATests
 
     Private Const Url As String = "http://travel.example/1001"
-    Private Const Center = XLAlignmentHorizontalValues.Center
+    Private Const Center As XLAlignmentHorizontalValues = XLAlignmentHorizontalValues.Center
 
     ''' <summary>A workbook with one sheet of this name, filled by build.</summary>
     Private Shared Function Sheet(ByVal name As String, ByVal build As Action(Of IXLWorksheet)) As IO.FileInfo
