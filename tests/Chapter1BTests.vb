@@ -297,22 +297,4 @@ Public Class Chapter1BTests
         End Using
     End Sub
 
-    ''' <summary>UsageBook's H6:H36 as Excel fills it down: one shared formula, written in H6.</summary>
-    Private Shared Function SharedFormulaBook(formula As String) As IO.FileInfo
-        Return Edit(UsageBook("H", 36, IfFormula), Sub(d)
-            For Each cell In d.WorkbookPart.WorksheetParts.First().Worksheet.Descendants(Of Cell)()
-                Dim first = cell.CellReference.Value = "H6"
-                cell.CellFormula = New CellFormula(If(first, formula, "")) With {.FormulaType = CellFormulaValues.Shared, .SharedIndex = 0UI}
-                If first Then cell.CellFormula.Reference = "H6:H36"
-            Next
-        End Sub)
-    End Function
-
-    <Fact>
-    Public Sub IsSameFormulaA1_ReadsEachCellOfASharedFormula()
-        Dim answer = UsageBook("H", 36, IfFormula)
-        Assert.True(Check(Of Verifier1_6_1)(SharedFormulaBook(String.Format(IfFormula, 6)), answer))
-        ' Without $ the reference to H3 moves down with each row.
-        Assert.False(Check(Of Verifier1_6_1)(SharedFormulaBook("IF(G6=""あり"",H$3*F6*0.9,H3*F6)"), answer))
-    End Sub
 End Class

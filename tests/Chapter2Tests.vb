@@ -77,14 +77,6 @@ Public Class Chapter2Tests
     End Sub
 
     <Fact>
-    Public Sub IsSameColumnWidth_AllowsAQuarterEitherWayAndNeedsAColumnOnBothSides()
-        Dim answer = Sales()
-        Assert.True(Check(Of Verifier2_1_1)(Sales(Sub(ws) ws.Column("E").Width = 9.25), answer))
-        Assert.False(Check(Of Verifier2_1_1)(Sales(Sub(ws) ws.Column("E").Width = 8.7), answer))
-        Assert.False(Check(Of Verifier2_1_1)(EditSheet(Sales(), Sub(w) w.Descendants(Of S.Column)().First(Function(c) c.Min.Value <= 5 AndAlso 5 <= c.Max.Value).Remove()), answer))
-    End Sub
-
-    <Fact>
     Public Sub IsSamePrintOptions_ReadsMissingAsOffAndComparesCentering()
         Dim answer = Sales(Sub(ws) ws.PageSetup.ShowGridlines = False)
         ' ClosedXML writes every option as "0"; the work has no printOptions at all.

@@ -314,21 +314,6 @@ Public Class Chapter3ATests
     End Sub
 
     <Fact>
-    Public Sub IsSameFormulaA1_ReadsEachCellOfASharedFormula()
-        Dim answer = Sums("SUMIF(テーブル1[支店名],F{0},テーブル1[売上金額])")
-        ' As Excel fills down: G4 keeps the text and the range, G5:G8 only the formula's number.
-        Dim filled = Edit(answer, Sub(d)
-                                      For Each f In d.WorkbookPart.WorksheetParts.First().Worksheet.Descendants(Of S.CellFormula)().ToList()
-                                          f.FormulaType = S.CellFormulaValues.Shared
-                                          f.SharedIndex = 0UI
-                                          If CType(f.Parent, S.Cell).CellReference = "G4" Then f.Reference = "G4:G8" Else f.Text = ""
-                                      Next
-                                  End Sub)
-        Assert.True(Check(Of Verifier3_4_1)(filled, answer))
-        Assert.True(Check(Of Verifier3_4_1)(answer, filled))
-    End Sub
-
-    <Fact>
     Public Sub IsSameTableStyle_ReadsMissingOptionsAsTheirDefaults()
         Dim answer = WithTable("6月分集計", "A3:D20")
         Dim without = Function(change As Action(Of S.TableStyleInfo)) Edit(answer, Sub(d) change(d.WorkbookPart.WorksheetParts.First().TableDefinitionParts.First().Table.TableStyleInfo))

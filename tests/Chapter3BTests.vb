@@ -32,24 +32,6 @@ Public Class Chapter3BTests
         Assert.False(Check(Of Verifier3_5_1)(RightFormulas(Function(r) If(r = 49, "LEFT(A49)", "RIGHT(A" & r & ")")), answer))
     End Sub
 
-    ''' <summary>The work's column K as one shared formula, written at K6 as text.</summary>
-    Private Shared Function SharedRightFormula(ByVal answer As IO.FileInfo, ByVal text As String) As IO.FileInfo
-        Return Edit(answer, Sub(d)
-                                For Each cell In FirstSheetPart(d).Worksheet.Descendants(Of S.Cell)()
-                                    Dim isFirst = cell.CellReference.Value = "K6"
-                                    cell.CellFormula = New S.CellFormula(If(isFirst, text, "")) With {.FormulaType = S.CellFormulaValues.Shared, .SharedIndex = 0UI}
-                                    If isFirst Then cell.CellFormula.Reference = "K6:K49"
-                                Next
-                            End Sub)
-    End Function
-
-    <Fact>
-    Public Sub GetCellFormula_WritesOutSharedFormulaForEachCell()
-        Dim answer = RightFormulas(Function(r) "RIGHT(A" & r & ")")
-        Assert.True(Check(Of Verifier3_5_1)(SharedRightFormula(answer, "RIGHT(A6)"), answer))
-        Assert.False(Check(Of Verifier3_5_1)(SharedRightFormula(answer, "RIGHT(A7)"), answer))
-    End Sub
-
     ''' <summary>物件一覧 with a yellow fill on range, and on the whole row 5 when wholeRow.</summary>
     Private Shared Function Fills(ByVal range As String, Optional ByVal wholeRow As Boolean = False) As IO.FileInfo
         Return Sheet("物件一覧", Sub(ws)

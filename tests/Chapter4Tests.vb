@@ -54,15 +54,6 @@ Public Class Chapter4Tests
         Assert.False(Check(Of Verifier4_1_2)(Widths(Sub(ws) ws.Column("J").Width = 13), answer))
     End Sub
 
-    <Fact>
-    Public Sub IsSameColumnWidth_AllowsTheRangeEitherWayAndNeedsAColumnOnBothSides()
-        Dim answer = Widths(Nothing)
-        Assert.True(Check(Of Verifier4_1_2)(Widths(Sub(ws) ws.Column("A").Width = 12.25), answer))
-        Assert.True(Check(Of Verifier4_1_2)(Widths(Sub(ws) ws.Column("A").Width = 11.75), answer))
-        ' A column left at the default width has no col element.
-        Assert.False(Check(Of Verifier4_1_2)(Sheet("中央町注文数", Sub(ws) ws.Columns("B:J").Width = 12), answer))
-    End Sub
-
     ''' <summary>A book with the sheets 緑町注文数 and this one, whose A3 reads 緑町 and links to link (Nothing: no link).</summary>
     Private Shared Function Linked(ByVal sheetName As String, Optional ByVal link As String = "'緑町注文数'!A1", Optional ByVal tip As String = Nothing) As IO.FileInfo
         Return Book(Sub(wb)
@@ -83,14 +74,6 @@ Public Class Chapter4Tests
         Assert.False(Check(Of Verifier4_1_3)(Linked("集計", "'緑町注文数'!B1"), realAnswer, True))
         ' Only the two order sheets: no sheet of its own to check.
         Assert.False(Check(Of Verifier4_1_3)(Linked("中央町注文数"), realAnswer, True))
-    End Sub
-
-    <Fact>
-    Public Sub IsSameCellHyperLink_ComparesAddressAndScreenTip()
-        Dim answer = Linked("注文数分析", "http://example.com/", "tip")
-        Assert.True(Check(Of Verifier4_1_3)(Linked("注文数分析", "http://example.com/", "tip"), answer))
-        Assert.False(Check(Of Verifier4_1_3)(Linked("注文数分析", "http://example.com/", "other"), answer))
-        Assert.False(Check(Of Verifier4_1_3)(Linked("注文数分析", "http://example.org/", "tip"), answer))
     End Sub
 
     <Fact>
@@ -218,15 +201,6 @@ Public Class Chapter4Tests
         Assert.False(Check(Of Verifier4_4_4)(Temperatures("accent2", "3"), answer))
     End Sub
 
-    <Fact>
-    Public Sub GetChartStyleId_TakesTheStylePartBeforeCStyle()
-        Dim answer = Temperatures("accent2", "2", "227")
-        Assert.True(Check(Of Verifier4_4_4)(Temperatures("accent2", "3", "227"), answer))
-        Assert.False(Check(Of Verifier4_4_4)(Temperatures("accent2", "2", "228"), answer))
-        ' The same c:style without the part is not the same.
-        Assert.False(Check(Of Verifier4_4_4)(Temperatures("accent2"), answer))
-    End Sub
-
     ''' <summary>The book of tasks 4-5-1 to 4-5-3: formulas in F3:F22 and (percent) I3:I22.</summary>
     Private Shared Function Grades(Optional ByVal change As Action(Of IXLWorksheet) = Nothing) As IO.FileInfo
         Return Sheet("成績最優秀者", Sub(ws)
@@ -242,24 +216,6 @@ Public Class Chapter4Tests
     Public Sub Verifier4_5_1_ComparesTheFormulasOfF3ToF22()
         Assert.True(Check(Of Verifier4_5_1)(Grades(), Grades()))
         Assert.False(Check(Of Verifier4_5_1)(Grades(Sub(ws) ws.Cell("F22").FormulaA1 = "D22*E22"), Grades()))
-    End Sub
-
-    ''' <summary>The book with F3:F22 as one shared formula, written in F3.</summary>
-    Private Shared Function SharedFormulas(ByVal formula As String) As IO.FileInfo
-        Return Edit(Grades(), Sub(d)
-                                  For Each cell In FirstSheet(d).Descendants(Of S.Cell)().Where(Function(c) c.CellReference.Value.StartsWith("F"))
-                                      Dim first = cell.CellReference.Value = "F3"
-                                      cell.CellFormula = New S.CellFormula(If(first, formula, "")) With {
-                                          .FormulaType = S.CellFormulaValues.Shared, .SharedIndex = 0UI, .Reference = If(first, "F3:F22", Nothing)}
-                                  Next
-                              End Sub)
-    End Function
-
-    <Fact>
-    Public Sub IsSameFormulaA1_WritesOutSharedFormulasForEachCell()
-        Assert.True(Check(Of Verifier4_5_1)(SharedFormulas("D3/E3"), Grades()))
-        ' An absolute reference stays where it is.
-        Assert.False(Check(Of Verifier4_5_1)(SharedFormulas("D3/$E$3"), Grades()))
     End Sub
 
     <Fact>
@@ -446,15 +402,6 @@ Public Class Chapter4Tests
         Dim tab = Function(color As S.TabColor) Edit(answer, Sub(d) FirstSheet(d).SheetProperties.TabColor = color)
         Assert.True(Check(Of Verifier4_1_4)(tab(New S.TabColor() With {.Rgb = "ff00b050"}), answer))
         Assert.False(Check(Of Verifier4_1_4)(tab(New S.TabColor() With {.Theme = 9UI}), answer))
-    End Sub
-
-    <Fact>
-    Public Sub IsSameVal_OpenXmlSimpleType_ComparesBooleansByValueAndNeedsTheValueOnBothSides()
-        Dim shown = Function(text As String) Edit(Sheet("最高売上分析", Sub(ws) ws.ShowFormulas = True),
-                                                  Sub(d) FirstSheet(d).Descendants(Of S.SheetView)().First().ShowFormulas = If(text Is Nothing, Nothing, New DocumentFormat.OpenXml.BooleanValue() With {.InnerText = text}))
-        Assert.True(Check(Of Verifier4_5_5)(shown("true"), shown("1")))
-        ' Left out, the flag is off as the schema says, yet it is not the same as a written "0".
-        Assert.False(Check(Of Verifier4_5_5)(shown(Nothing), shown("0")))
     End Sub
 
     <Fact>

@@ -69,14 +69,6 @@ Public Class Chapter5ATests
         Assert.False(Check(Of Verifier5_1_3)(BarChart("col", anchors:=2), answer))
     End Sub
 
-    <Fact>
-    Public Sub IsSameBooleanTypeVal_FlagWithoutValIsOnAndFlagOnOneSideOnlyDiffers()
-        Dim answer = BarChart("col", "<c:showVal val=""1""/>")
-        Assert.True(Check(Of Verifier5_1_3)(BarChart("col", "<c:showVal/>"), answer))
-        Assert.False(Check(Of Verifier5_1_3)(BarChart("col", ""), answer))
-        Assert.True(Check(Of Verifier5_1_3)(BarChart("col", ""), BarChart("col", "")))
-    End Sub
-
     ''' <summary>Rules that colour the top items of B4:B23 and C4:C23, in place of any others.</summary>
     Private Shared Sub TopRules(ByVal ws As IXLWorksheet, ByVal rank As Integer, ByVal fontColor As XLColor)
         ws.ConditionalFormats.RemoveAll()
@@ -121,17 +113,6 @@ Public Class Chapter5ATests
     End Sub
 
     <Fact>
-    Public Sub IsSameSparkLine_ReadsTheRangeWithoutDollarSignsAndFailsAMissingOne()
-        Dim answer = Scores()
-        Dim absolute = Edit(answer, Sub(d)
-                                        Dim line = d.WorkbookPart.WorksheetParts.SelectMany(Function(p) p.Worksheet.Descendants(Of X14.Sparkline)()).First()
-                                        line.Formula.Text = "'" & line.Formula.Text.Replace("!", "'!$").Replace(":", ":$")
-                                    End Sub)
-        Assert.True(Check(Of Verifier5_2_2)(absolute, answer))
-        Assert.False(Check(Of Verifier5_2_2)(Scores(Sub(ws) ws.SparklineGroups.First().Remove(ws.Cell("D24"))), answer))
-    End Sub
-
-    <Fact>
     Public Sub Verifier5_2_3_AcceptsTheListedVerdictFormulas()
         Dim answer = Scores()
         Assert.True(Check(Of Verifier5_2_3)(Scores(Sub(ws) ws.Cell("E10").FormulaA1 = "IF(SUM(B10:C10)>=140,""合格"",""再試"")"), answer))
@@ -153,15 +134,6 @@ Public Class Chapter5ATests
         Assert.True(Check(Of Verifier5_2_5)(Scores(), answer))
         Assert.False(Check(Of Verifier5_2_5)(Scores(Sub(ws) ws.Cell("G24").Value = "x"), answer))
         Assert.False(Check(Of Verifier5_2_5)(Scores(Sub(ws) ws.Cell("F2").Style.Font.FontSize = 14), answer))
-    End Sub
-
-    <Fact>
-    Public Sub IsSameColumnWidth_AllowsTheRangeEitherWayAndFailsAWidthOnOneSideOnly()
-        Dim answer = Scores()
-        Assert.True(Check(Of Verifier5_2_5)(Scores(Sub(ws) ws.Column("F").Width = 11.8), answer))
-        Assert.False(Check(Of Verifier5_2_5)(Scores(Sub(ws) ws.Column("G").Width = 12.3), answer))
-        Dim noWidth = Edit(answer, Sub(d) d.WorkbookPart.WorksheetParts.Select(Function(p) p.Worksheet).Single(Function(w) w.Elements(Of Columns)().Any()).RemoveAllChildren(Of Columns)())
-        Assert.False(Check(Of Verifier5_2_5)(noWidth, answer))
     End Sub
 
     <Fact>

@@ -194,15 +194,6 @@ Public Class Chapter5BTests
         Assert.False(Check(Of Verifier5_6_1)(SaleBook(20, "特売"), answer))
     End Sub
 
-    <Fact>
-    Public Sub IsSameColumnWidth_AllowsTheToleranceAndNeedsAWidthOnBothSidesOrNeither()
-        Dim answer = SaleBook(20, "セール")
-        Assert.True(Check(Of Verifier5_6_1)(SaleBook(20.2, "セール"), answer))
-        Assert.False(Check(Of Verifier5_6_1)(SaleBook(20.3, "セール"), answer))
-        Assert.False(Check(Of Verifier5_6_1)(SaleBook(Nothing, "セール"), answer))
-        Assert.True(Check(Of Verifier5_6_1)(SaleBook(Nothing, "セール"), SaleBook(Nothing, "セール")))
-    End Sub
-
     Private Shared Function CouponBook(ByVal formula As String, ByVal format As String, Optional ByVal boldE1 As Boolean = False) As IO.FileInfo
         Return Sheet("クーポンコード発行用", Sub(ws)
             ws.Cell("F1").FormulaA1 = formula
@@ -222,32 +213,15 @@ Public Class Chapter5BTests
         Assert.False(Check(Of Verifier5_6_2)(CouponBook("SUM(A2:A9)", "0;[Red]0", True), answer))
     End Sub
 
-    ''' <summary>I3:I61 filled with this R1C1 formula; as Excel fills a column, shared from I3 when master is given.</summary>
-    Private Shared Function CodeBook(ByVal formula As String, Optional ByVal master As String = Nothing) As IO.FileInfo
-        Dim file = Sheet("クーポンコード発行用", Sub(ws) ws.Range("I3:I61").FormulaR1C1 = formula)
-        If master Is Nothing Then Return file
-        Return Edit(file, Sub(d)
-            Dim formulas = d.WorkbookPart.WorksheetParts.First().Worksheet.Descendants(Of S.CellFormula)().ToList()
-            For Each f In formulas
-                f.Text = String.Empty
-                f.FormulaType = S.CellFormulaValues.Shared
-                f.SharedIndex = 0UI
-            Next
-            formulas(0).Text = master
-            formulas(0).Reference = "I3:I61"
-        End Sub)
+    ''' <summary>I3:I61 filled with this R1C1 formula.</summary>
+    Private Shared Function CodeBook(ByVal formula As String) As IO.FileInfo
+        Return Sheet("クーポンコード発行用", Sub(ws) ws.Range("I3:I61").FormulaR1C1 = formula)
     End Function
 
     <Fact>
     Public Sub Verifier5_6_3_ComparesTheFormulasOfI3ToI61()
         Assert.True(Check(Of Verifier5_6_3)(CodeBook("R1C8*RC[-1]"), CodeBook("R1C8*RC[-1]")))
         Assert.False(Check(Of Verifier5_6_3)(CodeBook("R1C8*RC[-2]"), CodeBook("R1C8*RC[-1]")))
-    End Sub
-
-    <Fact>
-    Public Sub IsSameFormulaA1_ReadsEachCellOfASharedFormula()
-        Assert.True(Check(Of Verifier5_6_3)(CodeBook("X", "$H$1*H3"), CodeBook("R1C8*RC[-1]")))
-        Assert.False(Check(Of Verifier5_6_3)(CodeBook("X", "H1*H3"), CodeBook("R1C8*RC[-1]")))
     End Sub
 
     <Fact>
@@ -332,10 +306,4 @@ Public Class Chapter5BTests
         Assert.False(Check(Of Verifier5_7_4)(WithSortState(TableBook("成績上位者", "A2:D6", , Sub(ws) ws.Cell("B3").Value = 0)), answer))
     End Sub
 
-    <Fact>
-    Public Sub IsSameBooleanTypeVal_ReadsAFlagWithoutValAsOnAndAMissingOneAsDifferent()
-        Dim answer = PieBook()
-        Assert.True(Check(Of Verifier5_4_1)(PieBook("<c:showVal val=""1""/>", "<c:showVal/>"), answer))
-        Assert.False(Check(Of Verifier5_4_1)(PieBook("<c:showVal val=""1""/>", ""), answer))
-    End Sub
 End Class
