@@ -122,16 +122,6 @@ Partial Public MustInherit Class AbstractSpreadsheetVerifier
     ''' and values (ignoring case, as in RGB colours) and the same children in the same order.
     ''' </summary>
     Private Shared Function IsSameStyleElement(ByVal work As OpenXmlElement, ByVal answer As OpenXmlElement) As Boolean
-        If work Is Nothing OrElse answer Is Nothing Then Return work Is answer
-        If work.LocalName <> answer.LocalName Then Return False
-
-        Dim attributes = Function(e As OpenXmlElement) e.GetAttributes().ToDictionary(Function(a) a.LocalName, Function(a) a.Value)
-        Dim workAttributes = attributes(work)
-        Dim answerAttributes = attributes(answer)
-        If workAttributes.Count <> answerAttributes.Count OrElse
-            workAttributes.Any(Function(a) Not answerAttributes.ContainsKey(a.Key) OrElse Not String.Equals(a.Value, answerAttributes(a.Key), StringComparison.OrdinalIgnoreCase)) Then Return False
-
-        Return work.ChildElements.Count = answer.ChildElements.Count AndAlso
-            work.ChildElements.Zip(answer.ChildElements, AddressOf IsSameStyleElement).All(Function(same) same)
+        Return String.Equals(ElementText(work), ElementText(answer), StringComparison.OrdinalIgnoreCase)
     End Function
 End Class

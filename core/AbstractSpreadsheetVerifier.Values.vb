@@ -96,26 +96,17 @@ Partial Public MustInherit Class AbstractSpreadsheetVerifier
     Protected Function IsSameOutlineLevel(ByVal sheetIndex As Integer, ByVal number As Integer, ByVal isColumn As Boolean, ByVal indexType As SheetIndexType) As Boolean
         If sheetIndex < 0 Then Return False
         If isColumn Then
-            Dim workColumn As Column = GetColumnOf(WorkDocument, sheetIndex, number)
-            Dim answerColumn As Column = GetColumnOf(AnswerDocument, sheetIndex, number)
+            Dim workColumn As Column = WorkDocument.GetColumn(sheetIndex, number)
+            Dim answerColumn As Column = AnswerDocument.GetColumn(sheetIndex, number)
             Return IsSameOutline(workColumn?.OutlineLevel, answerColumn?.OutlineLevel, workColumn?.Hidden, answerColumn?.Hidden)
         End If
-        Dim workRow As Row = GetRowOf(WorkDocument, sheetIndex, number)
-        Dim answerRow As Row = GetRowOf(AnswerDocument, sheetIndex, number)
+        Dim workRow As Row = WorkDocument.GetRow(sheetIndex, number)
+        Dim answerRow As Row = AnswerDocument.GetRow(sheetIndex, number)
         Return IsSameOutline(workRow?.OutlineLevel, answerRow?.OutlineLevel, workRow?.Hidden, answerRow?.Hidden)
     End Function
 
     Private Function IsSameOutline(ByVal workLevel As ByteValue, ByVal answerLevel As ByteValue, ByVal workHidden As BooleanValue, ByVal answerHidden As BooleanValue) As Boolean
         Return IsSameValOrDefault(workLevel, answerLevel, New ByteValue(CByte(0))) AndAlso IsSameValOrDefault(workHidden, answerHidden, New BooleanValue(False))
-    End Function
-
-    Private Shared Function GetRowOf(ByVal document As SpreadsheetDocument, ByVal sheetIndex As Integer, ByVal rowNumber As Integer) As Row
-        Return document.GetWorkSheet(sheetIndex).Descendants(Of Row)().FirstOrDefault(Function(r) If(r.RowIndex?.Value, 0UI) = rowNumber)
-    End Function
-
-    ''' <summary>The column element whose min to max span holds this column, or Nothing.</summary>
-    Private Shared Function GetColumnOf(ByVal document As SpreadsheetDocument, ByVal sheetIndex As Integer, ByVal columnNumber As Integer) As Column
-        Return document.GetWorkSheet(sheetIndex).Descendants(Of Column)().FirstOrDefault(Function(c) c.Min.Value <= columnNumber AndAlso columnNumber <= c.Max.Value)
     End Function
 
     ''' <summary>
