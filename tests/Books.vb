@@ -22,6 +22,18 @@ Public Module Books
         Return file
     End Function
 
+    ''' <summary>
+    ''' A workbook of one sheet of this name, that fill makes and change, when given, then alters
+    ''' (the work file's one change).
+    ''' </summary>
+    Public Function Sheet(ByVal name As String, Optional ByVal fill As Action(Of IXLWorksheet) = Nothing, Optional ByVal change As Action(Of IXLWorksheet) = Nothing) As IO.FileInfo
+        Return Book(Sub(wb)
+                        Dim worksheet = wb.AddWorksheet(name)
+                        fill?.Invoke(worksheet)
+                        change?.Invoke(worksheet)
+                    End Sub)
+    End Function
+
     ''' <summary>A copy of the file, changed through the Open XML SDK.</summary>
     Public Function Edit(ByVal file As IO.FileInfo, ByVal change As Action(Of DocumentFormat.OpenXml.Packaging.SpreadsheetDocument)) As IO.FileInfo
         Dim copy = file.CopyTo(NewFile(Nothing).FullName)
@@ -29,6 +41,11 @@ Public Module Books
             change(document)
         End Using
         Return copy
+    End Function
+
+    ''' <summary>A copy of the file with its first worksheet's part changed through the Open XML SDK.</summary>
+    Public Function EditSheet(ByVal file As IO.FileInfo, ByVal change As Action(Of WorksheetPart)) As IO.FileInfo
+        Return Edit(file, Sub(d) change(d.WorkbookPart.WorksheetParts.First()))
     End Function
 
     ''' <summary>Runs the checker T on the work and answer files, as the host calls it.</summary>

@@ -12,16 +12,6 @@ Public Class Chapter1ATests
     Private Const Url As String = "http://travel.example/1001"
     Private Const Center As XLAlignmentHorizontalValues = XLAlignmentHorizontalValues.Center
 
-    ''' <summary>A workbook with one sheet of this name, filled by build.</summary>
-    Private Shared Function Sheet(ByVal name As String, ByVal build As Action(Of IXLWorksheet)) As IO.FileInfo
-        Return Book(Sub(wb) build(wb.AddWorksheet(name)))
-    End Function
-
-    ''' <summary>A copy of a one-sheet workbook with its sheet's part changed.</summary>
-    Private Shared Function EditSheet(ByVal file As IO.FileInfo, ByVal change As Action(Of WorksheetPart)) As IO.FileInfo
-        Return Edit(file, Sub(d) change(d.WorkbookPart.WorksheetParts.First()))
-    End Function
-
     Private Shared Function Coupon(ByVal build As Action(Of IXLWorksheet)) As IO.FileInfo
         Return Sheet("クーポンコード発行用", build)
     End Function

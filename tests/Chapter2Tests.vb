@@ -6,16 +6,6 @@ Imports S = DocumentFormat.OpenXml.Spreadsheet
 
 Public Class Chapter2Tests
 
-    ''' <summary>A book of one sheet of this name.</summary>
-    Private Shared Function Sheet(ByVal name As String, ByVal fill As Action(Of IXLWorksheet)) As IO.FileInfo
-        Return Book(Sub(wb) fill(wb.AddWorksheet(name)))
-    End Function
-
-    ''' <summary>A copy of the book with its first worksheet changed through the Open XML SDK.</summary>
-    Private Shared Function EditSheet(ByVal file As IO.FileInfo, ByVal change As Action(Of S.Worksheet)) As IO.FileInfo
-        Return Edit(file, Sub(d) change(d.WorkbookPart.WorksheetParts.First().Worksheet))
-    End Function
-
     ''' <summary>A copy of the book whose first sheet's drawing holds this anchor's content, from B2.</summary>
     Private Shared Function WithDrawing(ByVal file As IO.FileInfo, ByVal content As String) As IO.FileInfo
         Return Edit(file, Sub(d) AddDrawing(d, 0, Anchor(1, 1, 5, 8, content)))
@@ -36,7 +26,7 @@ Public Class Chapter2Tests
 
     ''' <summary>The book with the col element that holds this column marked as fitted to its contents.</summary>
     Private Shared Function BestFit(ByVal file As IO.FileInfo, ByVal column As Integer) As IO.FileInfo
-        Return EditSheet(file, Sub(w) w.Descendants(Of S.Column)().First(Function(c) c.Min.Value <= column AndAlso column <= c.Max.Value).BestFit = True)
+        Return EditSheet(file, Sub(p) p.Worksheet.Descendants(Of S.Column)().First(Function(c) c.Min.Value <= column AndAlso column <= c.Max.Value).BestFit = True)
     End Function
 
     <Fact>
@@ -80,7 +70,7 @@ Public Class Chapter2Tests
     Public Sub IsSamePrintOptions_ReadsMissingAsOffAndComparesCentering()
         Dim answer = Sales(Sub(ws) ws.PageSetup.ShowGridlines = False)
         ' ClosedXML writes every option as "0"; the work has no printOptions at all.
-        Assert.True(Check(Of Verifier2_1_4)(EditSheet(answer, Sub(w) w.GetFirstChild(Of S.PrintOptions)().Remove()), answer))
+        Assert.True(Check(Of Verifier2_1_4)(EditSheet(answer, Sub(p) p.Worksheet.GetFirstChild(Of S.PrintOptions)().Remove()), answer))
         Assert.False(Check(Of Verifier2_1_4)(Sales(Sub(ws) ws.PageSetup.CenterHorizontally = True), Sales()))
     End Sub
 
@@ -170,8 +160,8 @@ Public Class Chapter2Tests
     <Fact>
     Public Sub IsSameSheetViewValues_ReadsMissingAttributesAsDefaults()
         Dim answer = Guide()
-        Assert.True(Check(Of Verifier2_2_6)(EditSheet(Guide(), Sub(w) w.SheetViews.GetFirstChild(Of S.SheetView)().ShowZeros = True), answer))
-        Assert.False(Check(Of Verifier2_2_6)(EditSheet(Guide(), Sub(w) w.SheetViews.GetFirstChild(Of S.SheetView)().View = S.SheetViewValues.PageLayout), answer))
+        Assert.True(Check(Of Verifier2_2_6)(EditSheet(Guide(), Sub(p) p.Worksheet.SheetViews.GetFirstChild(Of S.SheetView)().ShowZeros = True), answer))
+        Assert.False(Check(Of Verifier2_2_6)(EditSheet(Guide(), Sub(p) p.Worksheet.SheetViews.GetFirstChild(Of S.SheetView)().View = S.SheetViewValues.PageLayout), answer))
     End Sub
 
     ' 2-3: 研修受講者 with a table from A3 to G(lastRow).
@@ -512,11 +502,11 @@ Public Class Chapter2Tests
 
     <Fact>
     Public Sub IsSameFormulaA1_ReadsSharedFormulasAndTakesNoFormulaOnBothSidesAsSame()
-        Dim sharedFormulas = EditSheet(Records(), Sub(w)
-                                              For Each formula In w.Descendants(Of S.CellFormula)().ToList()
+        Dim sharedFormulas = EditSheet(Records(), Sub(p)
+                                              For Each formula In p.Worksheet.Descendants(Of S.CellFormula)().ToList()
                                                   formula.Parent.ReplaceChild(New S.CellFormula() With {.FormulaType = S.CellFormulaValues.Shared, .SharedIndex = 0UI}, formula)
                                               Next
-                                              Dim first = w.Descendants(Of S.CellFormula)().First()
+                                              Dim first = p.Worksheet.Descendants(Of S.CellFormula)().First()
                                               first.Reference = "E7:E33"
                                               first.Text = "PROPER(D7)"
                                           End Sub)

@@ -18,11 +18,6 @@ Public Class Chapter3ATests
                     End Sub, name)
     End Function
 
-    ''' <summary>A workbook with one sheet that change fills.</summary>
-    Private Shared Function Sheet(ByVal name As String, ByVal change As Action(Of IXLWorksheet)) As IO.FileInfo
-        Return Sheets(name, Sub(wb) change(wb.Worksheet(1)))
-    End Function
-
     <Fact>
     Public Sub Verifier3_1_1_ComparesSheetOrder()
         Dim answer = Sheets("優勝集計,優勝記録")

@@ -7,11 +7,6 @@ Imports S = DocumentFormat.OpenXml.Spreadsheet
 ''' <summary>Chapter 3, tasks 5 to 7: Verifier3_5_1 to Verifier3_7_4.</summary>
 Public Class Chapter3BTests
 
-    ''' <summary>A workbook with one sheet of this name, filled by fill.</summary>
-    Private Shared Function Sheet(ByVal name As String, ByVal fill As Action(Of IXLWorksheet)) As IO.FileInfo
-        Return Book(Sub(wb) fill(wb.AddWorksheet(name)))
-    End Function
-
     Private Shared Function FirstSheetPart(ByVal document As SpreadsheetDocument) As WorksheetPart
         Return CType(document.WorkbookPart.GetPartById(document.WorkbookPart.Workbook.Sheets.Elements(Of S.Sheet)().First().Id.Value), WorksheetPart)
     End Function

@@ -6,15 +6,6 @@ Imports S = DocumentFormat.OpenXml.Spreadsheet
 
 Public Class Chapter4Tests
 
-    ''' <summary>A book of one sheet that fill makes; change, when given, then alters it (the work file).</summary>
-    Private Shared Function Sheet(ByVal name As String, ByVal fill As Action(Of IXLWorksheet), Optional ByVal change As Action(Of IXLWorksheet) = Nothing) As IO.FileInfo
-        Return Book(Sub(wb)
-                        Dim ws = wb.AddWorksheet(name)
-                        fill(ws)
-                        If change IsNot Nothing Then change(ws)
-                    End Sub)
-    End Function
-
     ''' <summary>Text "R{row}C{column}" in every cell of the block from A1.</summary>
     Private Shared Sub Fill(ByVal ws As IXLWorksheet, ByVal rows As Integer, ByVal columns As Integer)
         For r = 1 To rows

@@ -8,14 +8,6 @@ Imports S = DocumentFormat.OpenXml.Spreadsheet
 ''' <summary>Chapter 5, tasks 5-4 to 5-7.</summary>
 Public Class Chapter5BTests
 
-    ''' <summary>A workbook with one sheet of this name, filled by fill.</summary>
-    Private Shared Function Sheet(ByVal name As String, Optional ByVal fill As Action(Of IXLWorksheet) = Nothing) As IO.FileInfo
-        Return Book(Sub(wb)
-            Dim ws = wb.AddWorksheet(name)
-            fill?.Invoke(ws)
-        End Sub)
-    End Function
-
     Private Shared Function ChartBook(ByVal sheetName As String, ByVal chart As String) As IO.FileInfo
         Return Edit(Sheet(sheetName), Sub(d) AddDrawing(d, 0, Anchor(0, 0, 5, 10, ChartFrame("{chart0}")), chart))
     End Function
