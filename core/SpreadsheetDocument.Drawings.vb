@@ -86,7 +86,7 @@ Partial Public Class SpreadsheetDocument
 
     ''' <summary>The drawing part of a worksheet or a chart sheet, or Nothing.</summary>
     Private Function GetDrawingsPart(ByVal sheetIndex As Integer) As DrawingsPart
-        Dim part As OpenXmlPart = Document.WorkbookPart.GetPartById(GetSheets()(sheetIndex).Id.Value)
+        Dim part As OpenXmlPart = GetSheetPart(sheetIndex)
         Return If(TryCast(part, WorksheetPart)?.DrawingsPart, TryCast(part, ChartsheetPart)?.DrawingsPart)
     End Function
 

@@ -72,7 +72,7 @@ Partial Public Class SpreadsheetDocument
 
     ''' <summary>The root element of the sheet at this index: a Worksheet, or a Chartsheet for a chart sheet.</summary>
     Friend Function GetSheetRootElement(ByVal sheetIndex As Integer) As OpenXmlPartRootElement
-        Return Document.WorkbookPart.GetPartById(GetSheets()(sheetIndex).Id.Value).RootElement
+        Return GetSheetPart(sheetIndex).RootElement
     End Function
 
     ''' <summary>The print orientation of a worksheet or chart sheet; portrait when none or "default" is set.</summary>

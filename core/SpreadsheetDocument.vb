@@ -34,7 +34,12 @@ Partial Public Class SpreadsheetDocument
 
     ''' <summary>The part of the worksheet at this index; Nothing for a chart sheet.</summary>
     Public Function GetWorkSheetPart(ByVal sheetIndex As Integer) As WorksheetPart
-        Return TryCast(Document.WorkbookPart.GetPartById(GetSheets()(sheetIndex).Id.Value), WorksheetPart)
+        Return TryCast(GetSheetPart(sheetIndex), WorksheetPart)
+    End Function
+
+    ''' <summary>The part of the sheet at this index: a worksheet's or a chart sheet's.</summary>
+    Friend Function GetSheetPart(ByVal sheetIndex As Integer) As OpenXmlPart
+        Return Document.WorkbookPart.GetPartById(GetSheets()(sheetIndex).Id.Value)
     End Function
 
     Public Function GetWorkSheet(ByVal sheetIndex As Integer) As Worksheet
