@@ -51,7 +51,7 @@ Partial Public Class SpreadsheetDocument
     ''' it comes first, as a two-cell anchor around the same object (without from and to).
     ''' </summary>
     Public Function GetTwoCellAncor(ByVal sheetIndex As Integer, Optional ByVal includeAlternateContent As Boolean = True) As List(Of Xdr.TwoCellAnchor)
-        If TypeOf GetSheetRootElement(sheetIndex) Is Chartsheet Then
+        If TypeOf GetSheetPart(sheetIndex) Is ChartsheetPart Then
             Return GetDrawingElements(Of Xdr.AbsoluteAnchor)(sheetIndex).
                 Select(Function(a) New Xdr.TwoCellAnchor(a.ChildElements.Where(Function(e) Not (TypeOf e Is Xdr.Position OrElse TypeOf e Is Xdr.Extent)).Select(Function(e) e.CloneNode(True)))).
                 Concat(GetDrawingElements(Of Xdr.TwoCellAnchor)(sheetIndex)).ToList()

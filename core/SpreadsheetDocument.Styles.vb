@@ -12,12 +12,12 @@ Partial Public Class SpreadsheetDocument
     End Function
 
     ''' <summary>
-    ''' The format of the cell: the stylesheet's CellFormats entry at its StyleIndex. A cell that is
-    ''' missing or has no StyleIndex has the default format (entry 0), or Nothing when
+    ''' The format of the cell: the stylesheet's CellFormats entry at its StyleIndex (see
+    ''' GetStyleIndex). A cell without one has the default format (entry 0), or Nothing when
     ''' defaultWhenUnstyled is False.
     ''' </summary>
     Public Function GetCellFormat(ByVal sheetIndex As Integer, ByVal rowNumber As Integer, ByVal columnNumber As Integer, Optional ByVal defaultWhenUnstyled As Boolean = True) As CellFormat
-        Dim styleIndex As UInt32Value = GetCell(sheetIndex, rowNumber, columnNumber)?.StyleIndex
+        Dim styleIndex As UInt32Value = GetStyleIndex(sheetIndex, rowNumber, columnNumber)
         If styleIndex Is Nothing AndAlso Not defaultWhenUnstyled Then Return Nothing
         Return StyleElementAt(Of CellFormat)(GetStyleSheet().CellFormats, styleIndex)
     End Function
@@ -37,9 +37,21 @@ Partial Public Class SpreadsheetDocument
         Return GetStyleSheet().DifferentialFormats?.Elements(Of DifferentialFormat)().ElementAtOrDefault(formatId)
     End Function
 
-    ''' <summary>The style of the cell's format (see below); a cell that is missing or has no StyleIndex has the default format.</summary>
+    ''' <summary>The style of the cell's format (see below); a cell without a StyleIndex (see GetStyleIndex) has the default format.</summary>
     Public Function GetCellStyle(ByVal sheetIndex As Integer, ByVal rowNumber As Integer, ByVal columnNumber As Integer) As CellStyle
-        Return GetCellStyle(If(GetCell(sheetIndex, rowNumber, columnNumber)?.StyleIndex?.Value, 0UI))
+        Return GetCellStyle(If(GetStyleIndex(sheetIndex, rowNumber, columnNumber)?.Value, 0UI))
+    End Function
+
+    ''' <summary>
+    ''' The StyleIndex that Excel shows the cell in: a stored cell's own; for a cell that the sheet
+    ''' does not store, its row's when the row has customFormat, else its column's; Nothing for none.
+    ''' </summary>
+    Private Function GetStyleIndex(ByVal sheetIndex As Integer, ByVal rowNumber As Integer, ByVal columnNumber As Integer) As UInt32Value
+        Dim cell As Cell = GetCell(sheetIndex, rowNumber, columnNumber)
+        If cell IsNot Nothing Then Return cell.StyleIndex
+        Dim row As Row = GetRow(sheetIndex, rowNumber)
+        If row?.CustomFormat IsNot Nothing AndAlso row.CustomFormat.Value AndAlso row.StyleIndex IsNot Nothing Then Return row.StyleIndex
+        Return GetColumn(sheetIndex, columnNumber)?.Style
     End Function
 
     ''' <summary>

@@ -23,7 +23,7 @@ Partial Public Class SpreadsheetDocument
         Dim cell As Cell = GetCell(sheetIndex, rowNumber, columnNumber)
         If cell Is Nothing Then Return String.Empty
         Dim type As CellValues = If(cell.DataType?.Value, CellValues.Number)
-        If type = CellValues.InlineString Then Return GetRichText(cell.InlineString)
+        If type = CellValues.InlineString Then Return If(cell.InlineString Is Nothing, String.Empty, GetRichText(cell.InlineString))
         If cell.CellValue Is Nothing Then Return String.Empty
 
         Dim value As String = cell.CellValue.Text

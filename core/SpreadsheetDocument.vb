@@ -37,9 +37,10 @@ Partial Public Class SpreadsheetDocument
         Return TryCast(GetSheetPart(sheetIndex), WorksheetPart)
     End Function
 
-    ''' <summary>The part of the sheet at this index: a worksheet's or a chart sheet's.</summary>
+    ''' <summary>The part of the sheet at this index: a worksheet's or a chart sheet's; Nothing for an index that the workbook lacks (-1).</summary>
     Friend Function GetSheetPart(ByVal sheetIndex As Integer) As OpenXmlPart
-        Return Document.WorkbookPart.GetPartById(GetSheets()(sheetIndex).Id.Value)
+        Dim sheet As Sheet = GetSheets().ElementAtOrDefault(sheetIndex)
+        Return If(sheet Is Nothing, Nothing, Document.WorkbookPart.GetPartById(sheet.Id.Value))
     End Function
 
     Public Function GetWorkSheet(ByVal sheetIndex As Integer) As Worksheet

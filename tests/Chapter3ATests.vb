@@ -56,9 +56,10 @@ Public Class Chapter3ATests
         Assert.False(Check(Of Verifier3_1_4)(Sheet("優勝集計", Sub(ws) ws.ShowFormulas = True), answer))
     End Sub
 
-    Private Shared Function Entries(ByVal names As String, ByVal bold As Boolean) As IO.FileInfo
+    Private Shared Function Entries(ByVal names As String, ByVal bold As Boolean, Optional ByVal fill As Action(Of IXLWorksheet) = Nothing) As IO.FileInfo
         Return Sheets(names, Sub(wb)
                                  Dim ws = wb.Worksheet("2017年秋大会エントリー")
+                                 fill?.Invoke(ws)
                                  ws.Cell("F16").Value = "16件目"
                                  ws.Cell("F16").Style.Font.Bold = bold
                              End Sub)
@@ -73,6 +74,12 @@ Public Class Chapter3ATests
         Assert.False(Check(Of Verifier3_1_5)(Entries("2017年秋大会エントリー,優勝集計", True), answer, False, {source}))
         ' Without the source book handed in, it fails.
         Assert.False(Check(Of Verifier3_1_5)(answer, answer))
+        ' A cell that the sheet does not store shows its row's style, else its column's.
+        Assert.True(Check(Of Verifier3_1_5)(Entries("優勝集計,2017年秋大会エントリー", True, Sub(ws) ws.Range("A1:F1").Style.Font.Bold = True),
+                                            Entries("優勝集計,2017年秋大会エントリー", True, Sub(ws) ws.Row(1).Style.Font.Bold = True), False, {source}))
+        Dim yellow = Entries("優勝集計,2017年秋大会エントリー", True, Sub(ws) ws.Column("F").Style.Fill.BackgroundColor = XLColor.Yellow)
+        Assert.True(Check(Of Verifier3_1_5)(Entries("優勝集計,2017年秋大会エントリー", True, Sub(ws) ws.Range("F1:F16").Style.Fill.BackgroundColor = XLColor.Yellow), yellow, False, {source}))
+        Assert.False(Check(Of Verifier3_1_5)(answer, yellow, False, {source}))
     End Sub
 
     Private Shared Function Decades(ByVal title As String, ByVal format As String, ByVal range As String) As IO.FileInfo
@@ -268,6 +275,8 @@ Public Class Chapter3ATests
         ' A listed range passes too.
         Assert.True(Check(Of Verifier3_4_2)(ChartBook(Chart("$B$8:$B$22", "$D$8:$D$22"), False), answer))
         Assert.False(Check(Of Verifier3_4_2)(ChartBook(Chart("$B$4:$B$8", "$C$4:$C$8"), False), answer))
+        ' A missing data sheet reads as a sheet without charts.
+        Assert.False(Check(Of Verifier3_4_2)(Edit(answer, Sub(d) d.WorkbookPart.Workbook.Sheets.Elements(Of S.Sheet)().First().Name = "データ"), answer))
         ' Real mode reads the answer's chart sheet, and the work's chart where it is.
         Dim realAnswer = ChartBook(Chart("$B$4:$B$8", "$D$4:$D$8"), True)
         Assert.True(Check(Of Verifier3_4_2)(answer, realAnswer, True))

@@ -31,6 +31,8 @@ Public Class Chapter5ATests
         Assert.False(Check(Of Verifier5_1_1)(Applications(Sub(wb) wb.Worksheet("申込状況").Cell("I45").Value = "x"), answer))
         Assert.False(Check(Of Verifier5_1_1)(Applications(Sub(wb) wb.Worksheet("池袋").Cell("B3").Value = "x"), answer))
         Assert.False(Check(Of Verifier5_1_1)(Applications(Sub(wb) wb.Worksheet("池袋").Name = "池袋2"), answer))
+        ' An inline string cell without text (as some tools save "") reads as empty.
+        Assert.True(Check(Of Verifier5_1_1)(EditSheet(answer, Sub(p) p.Worksheet.GetFirstChild(Of SheetData)().Append(New Row(New Cell With {.CellReference = "I4", .DataType = CellValues.InlineString}) With {.RowIndex = 4UI})), answer))
     End Sub
 
     <Fact>
