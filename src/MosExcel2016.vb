@@ -766,7 +766,7 @@ Public Class Verifier5_5_6
     Protected Overrides Function VerifyInner() As Boolean
 
         ' Only the first chart sheet part of each workbook is compared.
-        Dim workChartSheet As Chartsheet = WorkDocument.Document.WorkbookPart.ChartsheetParts.FirstOrDefault().Chartsheet
+        Dim workChartSheet As Chartsheet = WorkDocument.Document.WorkbookPart.ChartsheetParts.FirstOrDefault()?.Chartsheet
         Dim answerChartSheet As Chartsheet = AnswerDocument.Document.WorkbookPart.ChartsheetParts.FirstOrDefault().Chartsheet
 
         ' 作業結果にシートが存在する

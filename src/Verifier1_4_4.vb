@@ -26,7 +26,7 @@ Public Class Verifier1_4_4
     ''' <summary>
     ''' 除外するグラフid
     ''' </summary>
-    Private Const NonTargetGraphId = "2"
+    Private Const NonTargetGraphId = 2UI
 
     Protected Overrides Function VerifyInner() As Boolean
 

@@ -27,7 +27,7 @@ Public Class Verifier1_6_5
                 _expectedNumberFormats.Add("0.00_);[Red]\(0.00\)")
                 _expectedNumberFormats.Add("0.00_);\(0.00\)")
                 _expectedNumberFormats.Add("0.00;[Red]0.00")
-                _expectedNumberFormats.Add("0.00_ ;[Red]\-0.00\>")
+                _expectedNumberFormats.Add("0.00_ ;[Red]\-0.00\ ")
                 _expectedNumberFormats.Add("0.00;""△ ""0.00")
                 _expectedNumberFormats.Add("0.00;""▲ ""0.00")
             End If

@@ -42,7 +42,7 @@ Public Class Verifier2_2_1
 
     Protected Overrides Function VerifyInner() As Boolean
         Dim workSheetIndex As Integer = MyBase.WorkDocument.GetSheetIndex(TargetSheetName)
-        Dim answerSheetIndex As Integer = MyBase.WorkDocument.GetSheetIndex(TargetSheetName)
+        Dim answerSheetIndex As Integer = MyBase.AnswerDocument.GetSheetIndex(TargetSheetName)
 
         Dim shapes As List(Of DocumentFormat.OpenXml.Drawing.Spreadsheet.Shape) = MyBase.WorkDocument.GetShapes(workSheetIndex)
         ' The text box is identified as the first shape on the sheet that contains a gradient fill
@@ -302,7 +302,7 @@ Public Class Verifier2_2_2
 
     Protected Overrides Function VerifyInner() As Boolean
         Dim workSheetIndex As Integer = MyBase.WorkDocument.GetSheetIndex(TargetSheetName)
-        Dim answerSheetIndex As Integer = MyBase.WorkDocument.GetSheetIndex(TargetSheetName)
+        Dim answerSheetIndex As Integer = MyBase.AnswerDocument.GetSheetIndex(TargetSheetName)
         'セルスタイルの比較
         '計算対象は5～12行目まで。
         '5～12行目まで順にチェック
@@ -322,7 +322,7 @@ Public Class Verifier2_2_2
 
     Protected Overrides Function VerifyInnerMistake() As Boolean
         Dim workSheetIndex As Integer = MyBase.WorkDocument.GetSheetIndex(TargetSheetName)
-        Dim answerSheetIndex As Integer = MyBase.WorkDocument.GetSheetIndex(TargetSheetName)
+        Dim answerSheetIndex As Integer = MyBase.AnswerDocument.GetSheetIndex(TargetSheetName)
         'セルスタイルの比較
         '各計算対象にて初めてNGとなったものに対して
         '失敗したケースを判断するための処理
@@ -466,7 +466,7 @@ Public Class Verifier2_2_5
 
         ' Only the first picture on the sheet is compared.
         Dim copySourcePicture As DocumentFormat.OpenXml.Drawing.Spreadsheet.Picture = MyBase.WorkDocument.GetPictures(workSheetIndex).FirstOrDefault
-        Dim answerPicture As DocumentFormat.OpenXml.Drawing.Spreadsheet.Picture = MyBase.AnswerDocument.GetPictures(workSheetIndex).FirstOrDefault
+        Dim answerPicture As DocumentFormat.OpenXml.Drawing.Spreadsheet.Picture = MyBase.AnswerDocument.GetPictures(answerSheetIndex).FirstOrDefault
 
         If copySourcePicture Is Nothing Then
             Return False

@@ -11,8 +11,8 @@ Public Class Verifier2_6_2
 				_expectedFormulaBaseList = New List(Of String)
 				' {0} is replaced by the row number, so row 4 gives IF(G4<50,"注文数少","").
 				_expectedFormulaBaseList.Add("IF(G{0}<50,""注文数少"","""")")
-				_expectedFormulaBaseList.Add("IF(G{0}>50,"",""注文数少"""")")
-				_expectedFormulaBaseList.Add("IF(50<G{0},"",""注文数少"""")")
+				_expectedFormulaBaseList.Add("IF(G{0}>50,"""",""注文数少"")")
+				_expectedFormulaBaseList.Add("IF(50<G{0},"""",""注文数少"")")
 				_expectedFormulaBaseList.Add("IF(50>G{0},""注文数少"","""")")
 			End If
 			Return _expectedFormulaBaseList

@@ -107,12 +107,12 @@ Public Class Verifier3_6_1
     ''' </summary>
     Private Function IsSameCellFormulaA1(workSheetIndex As Integer, tableColumnIndex As Integer) As Boolean
         Dim columnIndex = SpreadsheetDocument.GetColumnNumberFromLetter(TableColumnLetterList(tableColumnIndex))
-        Dim expectedFormula As New List(Of String)
-        For Each item In ExpectedFormulaList
-            expectedFormula.Add(item)
-        Next
         'Row :[3:23]
         For rowIndex = 3 To 23
+            Dim expectedFormula As New List(Of String)
+            For Each item In ExpectedFormulaList
+                expectedFormula.Add(item)
+            Next
             expectedFormula.Add(String.Format(SumFG, rowIndex))
             expectedFormula.Add(String.Format(SumGF, rowIndex))
             expectedFormula.Add(String.Format(SumFColonG, rowIndex))

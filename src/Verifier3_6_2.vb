@@ -139,16 +139,16 @@ Public Class Verifier3_6_2
 
         ' A1形式で検討すべき数式へ書き換え
 
-        Dim expectedFmlaList As List(Of String) = New List(Of String)
-
-        ' テーブル自体が正常に移行したものであると仮定し、A1形式の表記を追加する。
-        For Each countblank As String In ExpectedFormulaList
-            ' Copying keeps the shared list unchanged when the per-row A1 forms are added.
-            expectedFmlaList.Add(countblank)
-        Next
-
         ' テーブル移行後の行-3行目の表記を許容
         For rowIndex As Integer = 3 To 23
+            Dim expectedFmlaList As List(Of String) = New List(Of String)
+
+            ' テーブル自体が正常に移行したものであると仮定し、A1形式の表記を追加する。
+            For Each countblank As String In ExpectedFormulaList
+                ' Copying keeps the shared list unchanged when the per-row A1 forms are added.
+                expectedFmlaList.Add(countblank)
+            Next
+
             expectedFmlaList.Add(String.Format(CountBlankFG, rowIndex))
             expectedFmlaList.Add(String.Format(CountBlankGF, rowIndex))
 

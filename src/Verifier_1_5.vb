@@ -102,7 +102,7 @@ Public Class Verifier1_5_4
         Dim workChartPart As DocumentFormat.OpenXml.Packaging.ChartPart =
                 WorkDocument.GetChartParts(workSheetIndex).FirstOrDefault()
         Dim answerChartPart As DocumentFormat.OpenXml.Packaging.ChartPart =
-                AnswerDocument.GetChartParts(workSheetIndex).FirstOrDefault()
+                AnswerDocument.GetChartParts(AnswerDocument.GetSheetIndex(TargetSheetName)).FirstOrDefault()
 
         '書き込み側の Chartに背景色が設定されていない場合 ⇒ 不正解
         If workChartPart.ChartDrawingPart Is Nothing Then

@@ -43,6 +43,15 @@ Public Module Books
         Return copy
     End Function
 
+    ''' <summary>A copy of the file whose first sheet is moved to the end of the sheet order.</summary>
+    Public Function FirstSheetLast(ByVal file As IO.FileInfo) As IO.FileInfo
+        Return Edit(file, Sub(d)
+                              Dim sheets = d.WorkbookPart.Workbook.Sheets
+                              sheets.AppendChild(sheets.FirstChild.CloneNode(True))
+                              sheets.FirstChild.Remove()
+                          End Sub)
+    End Function
+
     ''' <summary>A copy of the file with its first worksheet's part changed through the Open XML SDK.</summary>
     Public Function EditSheet(ByVal file As IO.FileInfo, ByVal change As Action(Of WorksheetPart)) As IO.FileInfo
         Return Edit(file, Sub(d) change(d.WorkbookPart.WorksheetParts.First()))

@@ -314,12 +314,12 @@ Public Class Chapter1ATests
     ''' The bar chart グラフ 1 and a pie-of-pie chart グラフ 2 anchored from G2 to this end (0-based
     ''' column and row; the column at this offset).
     ''' </summary>
-    Private Shared Function PieOfPie(ByVal toColumn As Integer, ByVal toRow As Integer, Optional ByVal secondPieSize As Integer = 75, Optional ByVal offset As Integer = 0) As IO.FileInfo
+    Private Shared Function PieOfPie(ByVal toColumn As Integer, ByVal toRow As Integer, Optional ByVal secondPieSize As Integer = 75, Optional ByVal offset As Integer = 0, Optional ByVal barName As String = "グラフ 1") As IO.FileInfo
         Dim pie = "<c:chart>" & Title("内訳") & "<c:plotArea><c:ofPieChart><c:ofPieType val=""pie""/><c:varyColors val=""1""/><c:ser><c:idx val=""0""/><c:order val=""0""/>" &
             "<c:cat><c:strRef><c:f>売上数集計!$A$2:$A$3</c:f><c:strCache><c:ptCount val=""2""/><c:pt idx=""0""><c:v>A</c:v></c:pt><c:pt idx=""1""><c:v>B</c:v></c:pt></c:strCache></c:strRef></c:cat>" &
             "<c:val><c:numRef><c:f>売上数集計!$B$2:$B$3</c:f></c:numRef></c:val></c:ser><c:dLbls><c:showVal val=""1""/></c:dLbls><c:gapWidth val=""100""/>" &
             "<c:secondPieSize val=""" & secondPieSize & """/></c:ofPieChart></c:plotArea><c:legend><c:legendPos val=""r""/></c:legend></c:chart>"
-        Dim anchors = Anchor(0, 0, 5, 12, ChartFrame("{chart0}", "グラフ 1")) &
+        Dim anchors = Anchor(0, 0, 5, 12, ChartFrame("{chart0}", barName)) &
             Anchor(6, 1, toColumn, toRow, ChartFrame("{chart1}", "グラフ 2").Replace("id=""2""", "id=""3""")).Replace("<xdr:colOff>0</xdr:colOff><xdr:row>" & toRow, "<xdr:colOff>" & offset & "</xdr:colOff><xdr:row>" & toRow)
         Return Charts(anchors, BarChart("商品別売上数"), pie)
     End Function
@@ -329,6 +329,8 @@ Public Class Chapter1ATests
         Assert.True(Check(Of Verifier1_4_4)(PieOfPie(12, 12), PieOfPie(12, 12)))
         Assert.False(Check(Of Verifier1_4_4)(PieOfPie(12, 12, 50), PieOfPie(12, 12)))
         Assert.False(Check(Of Verifier1_4_4)(PieOfPie(14, 12), PieOfPie(12, 12)))
+        ' The bar chart renamed, but still id 2.
+        Assert.False(Check(Of Verifier1_4_4)(PieOfPie(12, 12, barName:="グラフ 5"), PieOfPie(12, 12)))
     End Sub
 
     <Fact>

@@ -97,6 +97,8 @@ Public Class Chapter1BTests
         Assert.True(Check(Of Verifier1_5_4)(SalesBook(textColor:="FF0000"), answer))
         Assert.False(Check(Of Verifier1_5_4)(SalesBook(textColor:="0000FF"), answer))
         Assert.False(Check(Of Verifier1_5_4)(SalesBook(), answer))
+        ' The chart sheet is found in each book by its name.
+        Assert.True(Check(Of Verifier1_5_4)(FirstSheetLast(answer), answer))
     End Sub
 
     <Fact>
@@ -189,6 +191,7 @@ Public Class Chapter1BTests
         Dim answer = formatted("0.00_);[Red]\(0.00\)", False)
         ' Any format of the list stands for another, and the font is not compared.
         Assert.True(Check(Of Verifier1_6_5)(formatted("0.00;[Red]0.00", True), answer))
+        Assert.True(Check(Of Verifier1_6_5)(formatted("0.00_ ;[Red]\-0.00\ ", False), answer))
         Assert.False(Check(Of Verifier1_6_5)(formatted("0.0", False), answer))
     End Sub
 

@@ -119,6 +119,9 @@ Public Class Chapter2Tests
         Dim answer = WithDrawing(Guide(), GradientTextBox("5400000"))
         Assert.True(Check(Of Verifier2_2_1)(WithDrawing(Guide(), GradientTextBox("5400000")), answer))
         Assert.False(Check(Of Verifier2_2_1)(WithDrawing(Guide(), GradientTextBox("0")), answer))
+        ' The answer's sheet is found in the answer, wherever the work's stands.
+        Dim withCover = WithDrawing(Guide(Sub(ws) ws.Workbook.AddWorksheet("表紙")), GradientTextBox("5400000"))
+        Assert.True(Check(Of Verifier2_2_1)(FirstSheetLast(withCover), withCover))
     End Sub
 
     <Fact>
@@ -127,6 +130,8 @@ Public Class Chapter2Tests
         Assert.True(Check(Of Verifier2_2_2)(Guide(), answer))
         Assert.False(Check(Of Verifier2_2_2)(Guide(Sub(ws) ws.Cell("B7").Style.Font.Bold = False), answer))
         Assert.False(Check(Of Verifier2_2_2)(Guide(Sub(ws) ws.Cell("C6").Style.Font.Bold = True), answer))
+        Dim withCover = Guide(Sub(ws) ws.Workbook.AddWorksheet("表紙"))
+        Assert.True(Check(Of Verifier2_2_2)(FirstSheetLast(withCover), withCover))
     End Sub
 
     <Fact>
@@ -148,6 +153,8 @@ Public Class Chapter2Tests
         Dim answer = WithDrawing(Guide(), ShadowPicture("76200"))
         Assert.True(Check(Of Verifier2_2_5)(WithDrawing(Guide(), ShadowPicture("76200")), answer))
         Assert.False(Check(Of Verifier2_2_5)(WithDrawing(Guide(), ShadowPicture("50800")), answer))
+        Dim withCover = WithDrawing(Guide(Sub(ws) ws.Workbook.AddWorksheet("表紙")), ShadowPicture("76200"))
+        Assert.True(Check(Of Verifier2_2_5)(FirstSheetLast(withCover), withCover))
     End Sub
 
     <Fact>
@@ -433,6 +440,7 @@ Public Class Chapter2Tests
     Public Sub Verifier2_6_2_AcceptsTheListedFormsOfTheIfFormulas()
         Dim answer = Orders()
         Assert.True(Check(Of Verifier2_6_2)(Orders("緑町注文数", "H10", "IF(50>G10,""注文数少"","""")"), answer))
+        Assert.True(Check(Of Verifier2_6_2)(Orders("緑町注文数", "H10", "IF(G10>50,"""",""注文数少"")"), answer))
         Assert.False(Check(Of Verifier2_6_2)(Orders("緑町注文数", "H10", "IF(G10<=50,""注文数少"","""")"), answer))
     End Sub
 

@@ -152,6 +152,7 @@ Public Class Chapter5BTests
         Dim answer = chartSheet("<oddHeader>&amp;C&amp;A</oddHeader><oddFooter>&amp;C&amp;P</oddFooter>")
         Assert.True(Check(Of Verifier5_5_6)(answer, answer))
         Assert.False(Check(Of Verifier5_5_6)(chartSheet("<oddHeader>&amp;C&amp;A</oddHeader>"), answer))
+        Assert.False(Check(Of Verifier5_5_6)(Sheet("来客数集計"), answer))
     End Sub
 
     Private Shared Function PrivacyBook(ByVal comment As Boolean, ByVal filterPrivacy As Boolean) As IO.FileInfo
