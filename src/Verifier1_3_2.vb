@@ -94,6 +94,10 @@ Public Class Verifier1_3_2
             Return True
         End If
 
+        If workTableStyle Is Nothing OrElse answerTableStyle Is Nothing Then
+            Return False
+        End If
+
         If Not IsSameVal_OpenXmlSimpleType(answerTableStyle.Name, workTableStyle.Name) Then
             Return False
         End If

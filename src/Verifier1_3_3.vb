@@ -143,15 +143,15 @@ Public Class Verifier1_3_3
     Private Function IsSameCellFormulaA1(workSheetIndex As Integer, tableColumnIndex As Integer) As Boolean
         Dim tableColumnNum As Integer = Zalrovan.Mos.Mos2016.Core.SpreadsheetDocument.GetColumnNumberFromLetter(TableColumnLetterList(tableColumnIndex))
 
-        ' Copied so that the per-row A1 formulas go into a local list, not the shared
-        ' ExpectedFormulaList.
-        Dim formulaList As New List(Of String)
-        For Each f In ExpectedFormulaList
-            formulaList.Add(f)
-        Next
         ' Rows 4 to 38 are the data rows under the header in row 3. For example, for row 5 "F5*E5"
         ' and "E5*F5" are accepted alongside the structured forms.
         For idx As Integer = 4 To 38
+            ' Copied so that the per-row A1 formulas go into a local list, not the shared
+            ' ExpectedFormulaList.
+            Dim formulaList As New List(Of String)
+            For Each f In ExpectedFormulaList
+                formulaList.Add(f)
+            Next
             formulaList.Add(String.Format(FTimesE, idx))
             formulaList.Add(String.Format(ETimesF, idx))
             If Not IsSameFormulaA1(workSheetIndex, idx, tableColumnNum, formulaList, SheetIndexType.Excel) Then

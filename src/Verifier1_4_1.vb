@@ -59,6 +59,10 @@ Public Class Verifier1_4_1
             Return True
         End If
 
+        If workChartTitle Is Nothing OrElse answerChartTitle Is Nothing Then
+            Return False
+        End If
+
         Dim workParagraphList As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Paragraph) = workChartTitle.Descendants(Of DocumentFormat.OpenXml.Drawing.Paragraph)()
         Dim answerParagraphList As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Paragraph) = answerChartTitle.Descendants(Of DocumentFormat.OpenXml.Drawing.Paragraph)()
         ' The paragraph count is compared before the text because the joined text loses paragraph

@@ -20,6 +20,10 @@ Public Class Verifier1_4_3
         Dim answerCategoryAxis = AnswerDocument.GetCategoryAxises(answerSheetIndex).FirstOrDefault
         Dim answerValueAxis = AnswerDocument.GetValueAxis(answerSheetIndex).FirstOrDefault
 
+        If workCategoryAxis Is Nothing OrElse workValueAxis Is Nothing Then
+            Return False
+        End If
+
         ' Orientation is minMax or maxMin, so reversing the category order is detected here.
         If Not workCategoryAxis.Scaling.Orientation.Val.Value = answerCategoryAxis.Scaling.Orientation.Val.Value Then
             Return False

@@ -52,7 +52,7 @@ Public Class Verifier1_4_4
 
         For Each workChart In workCharts
             ' 対象グラフの除外
-            If workChart.Title.InnerText = NontargetGraphName Then
+            If workChart.Title IsNot Nothing AndAlso workChart.Title.InnerText = NontargetGraphName Then
                 Continue For
             End If
 
@@ -65,7 +65,7 @@ Public Class Verifier1_4_4
 
         For Each answerChart In answerCharts
             ' 対象グラフの除外
-            If answerChart.Title.InnerText = NontargetGraphName Then
+            If answerChart.Title IsNot Nothing AndAlso answerChart.Title.InnerText = NontargetGraphName Then
                 Continue For
             End If
 
@@ -377,6 +377,9 @@ Public Class Verifier1_4_4
 
         Dim workStringPoints = workSrtRef.StringCache.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.StringPoint).ToList
         Dim answerStringPoints = answerSrtRef.StringCache.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.StringPoint).ToList
+        If Not workStringPoints.Count = answerStringPoints.Count Then
+            Return False
+        End If
 
         For i As Integer = 0 To workStringPoints.Count - 1
             Dim workStringPoint As DocumentFormat.OpenXml.Drawing.Charts.StringPoint = workStringPoints(i)

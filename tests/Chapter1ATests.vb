@@ -251,6 +251,8 @@ Public Class Chapter1ATests
         Dim realAnswer = EditTable(SalesTable(True), structured)
         Assert.True(Check(Of Verifier1_3_3)(EditTable(SalesTable(False), Sub(t) t.TableColumns.Elements(Of S.TableColumn)().Last().RemoveAllChildren()), realAnswer, True))
         Assert.False(Check(Of Verifier1_3_3)(SalesTable(True, "RC[-2]+RC[-1]"), realAnswer, True))
+        ' Row 5 keeps row 4's formula.
+        Assert.False(Check(Of Verifier1_3_3)(SalesTable(False, change:=Sub(t) t.Worksheet.Cell("G5").FormulaA1 = "E4*F4"), answer))
     End Sub
 
     <Fact>
@@ -264,6 +266,7 @@ Public Class Chapter1ATests
     Private Const Count As String = "売上数集計"
 
     Private Shared Function Title(ByVal text As String) As String
+        If text Is Nothing Then Return ""
         Return "<c:title><c:tx><c:rich><a:bodyPr/><a:p><a:r><a:t>" & text & "</a:t></a:r></a:p></c:rich></c:tx></c:title>"
     End Function
 
@@ -287,6 +290,7 @@ Public Class Chapter1ATests
     Public Sub Verifier1_4_1_ComparesTheBarChartTitle()
         Assert.True(Check(Of Verifier1_4_1)(Bar("商品別売上数"), Bar("商品別売上数")))
         Assert.False(Check(Of Verifier1_4_1)(Bar("売上数"), Bar("商品別売上数")))
+        Assert.False(Check(Of Verifier1_4_1)(Bar(Nothing), Bar("商品別売上数")))
     End Sub
 
     <Fact>
@@ -314,8 +318,8 @@ Public Class Chapter1ATests
     ''' The bar chart グラフ 1 and a pie-of-pie chart グラフ 2 anchored from G2 to this end (0-based
     ''' column and row; the column at this offset).
     ''' </summary>
-    Private Shared Function PieOfPie(ByVal toColumn As Integer, ByVal toRow As Integer, Optional ByVal secondPieSize As Integer = 75, Optional ByVal offset As Integer = 0, Optional ByVal barName As String = "グラフ 1") As IO.FileInfo
-        Dim pie = "<c:chart>" & Title("内訳") & "<c:plotArea><c:ofPieChart><c:ofPieType val=""pie""/><c:varyColors val=""1""/><c:ser><c:idx val=""0""/><c:order val=""0""/>" &
+    Private Shared Function PieOfPie(ByVal toColumn As Integer, ByVal toRow As Integer, Optional ByVal secondPieSize As Integer = 75, Optional ByVal offset As Integer = 0, Optional ByVal barName As String = "グラフ 1", Optional ByVal pieTitle As String = "内訳") As IO.FileInfo
+        Dim pie = "<c:chart>" & Title(pieTitle) & "<c:plotArea><c:ofPieChart><c:ofPieType val=""pie""/><c:varyColors val=""1""/><c:ser><c:idx val=""0""/><c:order val=""0""/>" &
             "<c:cat><c:strRef><c:f>売上数集計!$A$2:$A$3</c:f><c:strCache><c:ptCount val=""2""/><c:pt idx=""0""><c:v>A</c:v></c:pt><c:pt idx=""1""><c:v>B</c:v></c:pt></c:strCache></c:strRef></c:cat>" &
             "<c:val><c:numRef><c:f>売上数集計!$B$2:$B$3</c:f></c:numRef></c:val></c:ser><c:dLbls><c:showVal val=""1""/></c:dLbls><c:gapWidth val=""100""/>" &
             "<c:secondPieSize val=""" & secondPieSize & """/></c:ofPieChart></c:plotArea><c:legend><c:legendPos val=""r""/></c:legend></c:chart>"
@@ -331,6 +335,8 @@ Public Class Chapter1ATests
         Assert.False(Check(Of Verifier1_4_4)(PieOfPie(14, 12), PieOfPie(12, 12)))
         ' The bar chart renamed, but still id 2.
         Assert.False(Check(Of Verifier1_4_4)(PieOfPie(12, 12, barName:="グラフ 5"), PieOfPie(12, 12)))
+        ' The pie's title is not checked.
+        Assert.True(Check(Of Verifier1_4_4)(PieOfPie(12, 12, pieTitle:=Nothing), PieOfPie(12, 12)))
     End Sub
 
     <Fact>
