@@ -47,7 +47,7 @@ Public Class Verifier3_1_1
 		Dim targetSheetNameList As New List(Of String)(WorkSheetNameList)
 
 		Dim realSheetIndex As Integer = WorkDocument.GetSheetIndex(TargetSheetNameForReal)
-		If realSheetIndex > 0 Then
+		If realSheetIndex >= 0 Then
 			If WorkDocument.GetSheets().Count >= 4 Then Return False
 			targetSheetNameList.Add(TargetSheetNameForReal)
 		Else

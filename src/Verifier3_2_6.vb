@@ -57,7 +57,7 @@ Public Class Verifier3_2_6
 
         '値が含まれていないことをチェック
 
-        If workSheetData.HasChildren Then Return False
+        If workSheetData?.HasChildren Then Return False
 
         Return True
 

@@ -122,8 +122,11 @@ Public Class Verifier3_4_2
         '' カテゴリが同じであることを確認（同じかリストのいずれかに該当する）
         Dim categoryAxisWork As CategoryAxisData = workChart.Descendants(Of CategoryAxisData).FirstOrDefault
         Dim categoryAxisAnswer As CategoryAxisData = answerChart.Descendants(Of CategoryAxisData).FirstOrDefault
-        Dim catFormulaWork As String = categoryAxisWork.StringReference.Formula.Text
+        Dim catFormulaWork As String = categoryAxisWork?.StringReference?.Formula.Text
         Dim catFormulaAnswer As String = categoryAxisAnswer.StringReference.Formula.Text
+        If catFormulaWork Is Nothing Then
+            Return False
+        End If
         ' The empty branch means that an exact match with the answer is accepted. Otherwise
         ' the range must be one of the listed ranges.
         If catFormulaWork.Equals(catFormulaAnswer) Then
@@ -136,8 +139,11 @@ Public Class Verifier3_4_2
         '' データソースが同じであることを確認（同じかリストのいずれかに該当する）
         Dim valueWork As Values = workChart.Descendants(Of Values).FirstOrDefault
         Dim valueAnswer As Values = answerChart.Descendants(Of Values).FirstOrDefault
-        Dim valFormulaWork As String = valueWork.NumberReference.Formula.Text
+        Dim valFormulaWork As String = valueWork?.NumberReference?.Formula.Text
         Dim valFormulaAnswer As String = valueAnswer.NumberReference.Formula.Text
+        If valFormulaWork Is Nothing Then
+            Return False
+        End If
         If valFormulaWork.Equals(valFormulaAnswer) Then
         Else
             If Not ExpectedValFormulaList.Contains(valFormulaWork) Then

@@ -102,7 +102,8 @@ Public Class Verifier3_4_3
     ''' <summary>
     ''' The check runs at three levels: units, unit value, then label. At each level one side
     ''' missing fails, and both missing ends the check as a match. Deeper levels are then not
-    ''' compared.
+    ''' compared. A label that keeps its default text has no text or text properties of its own:
+    ''' these read as empty.
     ''' </summary>
     Private Function IsSameDisplayUnits(workDisplayUnits As DisplayUnits, answerDisplayUnits As DisplayUnits) As Boolean
         '' どちらかがnullならfalse
@@ -142,8 +143,8 @@ Public Class Verifier3_4_3
             Return True
         End If
         '' DisplayUnitsLabelのChartText（ラベルというがタイトルに設定できる項目）値の確認
-        Dim workBodyProperties As DocumentFormat.OpenXml.Drawing.BodyProperties = workDisplayUnitsLabel.ChartText.RichText.BodyProperties
-        Dim answerBodyProperties As DocumentFormat.OpenXml.Drawing.BodyProperties = answerDisplayUnitsLabel.ChartText.RichText.BodyProperties
+        Dim workBodyProperties As DocumentFormat.OpenXml.Drawing.BodyProperties = If(workDisplayUnitsLabel.ChartText?.RichText?.BodyProperties, New DocumentFormat.OpenXml.Drawing.BodyProperties())
+        Dim answerBodyProperties As DocumentFormat.OpenXml.Drawing.BodyProperties = If(answerDisplayUnitsLabel.ChartText?.RichText?.BodyProperties, New DocumentFormat.OpenXml.Drawing.BodyProperties())
         ' Rotation, overflow and vertical text settings of the label's own text must all match
         ' the answer.
         If Not IsSameVal_OpenXmlSimpleType(workBodyProperties.Rotation, answerBodyProperties.Rotation, Nothing) Then
@@ -157,13 +158,13 @@ Public Class Verifier3_4_3
         End If
         ' The label wording is compared exactly. InnerText joins all runs, so text split
         ' across runs still compares as one string.
-        If Not workDisplayUnitsLabel.ChartText.RichText.InnerText.Equals(answerDisplayUnitsLabel.ChartText.RichText.InnerText) Then
+        If Not String.Equals(workDisplayUnitsLabel.ChartText?.RichText?.InnerText, answerDisplayUnitsLabel.ChartText?.RichText?.InnerText) Then
             Return False
         End If
 
         '' DisplayUnitsLabelのTextProperties（ラベルというが文字表記に関する項目）値の確認
-        workBodyProperties = workDisplayUnitsLabel.TextProperties.BodyProperties
-        answerBodyProperties = answerDisplayUnitsLabel.TextProperties.BodyProperties
+        workBodyProperties = If(workDisplayUnitsLabel.TextProperties?.BodyProperties, New DocumentFormat.OpenXml.Drawing.BodyProperties())
+        answerBodyProperties = If(answerDisplayUnitsLabel.TextProperties?.BodyProperties, New DocumentFormat.OpenXml.Drawing.BodyProperties())
         If Not IsSameVal_OpenXmlSimpleType(workBodyProperties.Rotation, answerBodyProperties.Rotation, Nothing) Then
             Return False
         End If

@@ -74,6 +74,9 @@ Public Class Verifier3_4_4
         '' どちらも設定しないことは認める
         If workTitle Is Nothing AndAlso answerTitle Is Nothing Then
         Else
+            If workTitle Is Nothing OrElse answerTitle Is Nothing Then
+                Return False
+            End If
             '' 内容が同じであることを確認
             If Not workTitle.InnerText.Equals(answerTitle.InnerText) Then
                 Return False

@@ -67,6 +67,9 @@ Public Class Verifier3_6_1
 
         Dim workTable As Table = WorkDocument.GetTables(workSheetIndex).FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))
         Dim answerTable As Table = AnswerDocument.GetTables(answerSheetIndex).FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))
+        If workTable Is Nothing Then
+            Return False
+        End If
 
         Dim workTablecolumn As IEnumerable(Of TableColumn) = workTable.TableColumns.Elements(Of TableColumn)
         Dim answerTablecolumn As IEnumerable(Of TableColumn) = answerTable.TableColumns.Elements(Of TableColumn)

@@ -83,6 +83,9 @@ Public Class Verifier3_6_2
         Dim aDocTable As DocumentFormat.OpenXml.Spreadsheet.Table =
             AnswerDocument.GetTables(answerSheetIndex).
                 FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))
+        If wDocTable Is Nothing Then
+            Return False
+        End If
 
         ' Indexing these sequences is zero-based, matching the keys of TableColumnLetterList.
         Dim workTableColumns = wDocTable.TableColumns.Elements(Of DocumentFormat.OpenXml.Spreadsheet.TableColumn)()

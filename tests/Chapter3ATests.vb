@@ -176,6 +176,9 @@ Public Class Chapter3ATests
         Assert.False(Check(Of Verifier3_2_6)(Sheets("分類別,年代別,売上報告"), answer))
         ' A value left in 売上報告 is a mistake.
         Assert.False(Check(Of Verifier3_2_6)(Sheets(Names, Sub(wb) wb.Worksheet(3).Cell("B3").Value = 5), answer))
+        ' A 売上報告 without sheetData holds no values.
+        Dim report = Sheets("売上報告")
+        Assert.True(Check(Of Verifier3_2_6)(EditSheet(report, Sub(p) p.Worksheet.RemoveAllChildren(Of S.SheetData)()), report))
     End Sub
 
     ''' <summary>A sheet with a table over this range (headers 列1, 列2...) that change then sets.</summary>
@@ -275,6 +278,7 @@ Public Class Chapter3ATests
         ' A listed range passes too.
         Assert.True(Check(Of Verifier3_4_2)(ChartBook(Chart("$B$8:$B$22", "$D$8:$D$22"), False), answer))
         Assert.False(Check(Of Verifier3_4_2)(ChartBook(Chart("$B$4:$B$8", "$C$4:$C$8"), False), answer))
+        Assert.False(Check(Of Verifier3_4_2)(ChartBook(Chart("$B$4:$B$8", "$D$4:$D$8").Replace("strRef", "numRef"), False), answer))
         ' A missing data sheet reads as a sheet without charts.
         Assert.False(Check(Of Verifier3_4_2)(Edit(answer, Sub(d) d.WorkbookPart.Workbook.Sheets.Elements(Of S.Sheet)().First().Name = "データ"), answer))
         ' Real mode reads the answer's chart sheet, and the work's chart where it is.
@@ -298,6 +302,10 @@ Public Class Chapter3ATests
         Assert.False(Check(Of Verifier3_4_3)(ChartBook(Chart("$B$4:$B$8", "$D$4:$D$8", valueAxis:=Units("millions", "千")), False), answer))
         Assert.False(Check(Of Verifier3_4_3)(ChartBook(Chart("$B$4:$B$8", "$D$4:$D$8", valueAxis:=Units("thousands", "万")), False), answer))
         Assert.True(Check(Of Verifier3_4_3)(answer, ChartBook(thousands, True), True))
+        ' A label that keeps its default text has no text of its own.
+        Dim plain = ChartBook(Chart("$B$4:$B$8", "$D$4:$D$8", valueAxis:="<c:dispUnits><c:builtInUnit val=""thousands""/><c:dispUnitsLbl/></c:dispUnits>"), False)
+        Assert.True(Check(Of Verifier3_4_3)(plain, plain))
+        Assert.False(Check(Of Verifier3_4_3)(plain, answer))
     End Sub
 
     <Fact>
@@ -306,6 +314,9 @@ Public Class Chapter3ATests
         Assert.True(Check(Of Verifier3_4_4)(answer, answer))
         Assert.False(Check(Of Verifier3_4_4)(ChartBook(Chart("$B$4:$B$8", "$D$4:$D$8"), False), answer))
         Assert.False(Check(Of Verifier3_4_4)(ChartBook(Chart("$B$4:$B$8", "$D$4:$D$8", title:="上位"), True), answer))
+        Dim untitled = ChartBook(Text.RegularExpressions.Regex.Replace(Chart("$B$4:$B$8", "$D$4:$D$8"), "<c:title>.*</c:title>", ""), True)
+        Assert.False(Check(Of Verifier3_4_4)(untitled, answer))
+        Assert.False(Check(Of Verifier3_4_4)(answer, untitled))
     End Sub
 
     <Fact>

@@ -176,6 +176,8 @@ Public Class Chapter3BTests
         Assert.False(Check(Of Verifier3_6_1)(answer, Scores(False)))
         ' Each row takes only its own row's forms.
         Assert.False(Check(Of Verifier3_6_1)(Scores(False, Sub(ws) ws.Cell("H10").FormulaA1 = "SUM(F4:G4)"), answer))
+        ' No table over A3:I23.
+        Assert.False(Check(Of Verifier3_6_1)(Sheet("修了テスト成績"), answer))
     End Sub
 
     <Fact>
@@ -185,6 +187,7 @@ Public Class Chapter3BTests
         Assert.True(Check(Of Verifier3_6_2)(Scores(False), answer))
         Assert.False(Check(Of Verifier3_6_2)(Scores(False, Sub(ws) ws.Cell("I23").FormulaA1 = "COUNTA(F23:G23)"), answer))
         Assert.False(Check(Of Verifier3_6_2)(Scores(False, Sub(ws) ws.Cell("I12").FormulaA1 = "COUNTBLANK(F5:G5)"), answer))
+        Assert.False(Check(Of Verifier3_6_2)(Sheet("修了テスト成績"), answer))
     End Sub
 
     ''' <summary>修了テスト成績 with F, G and H of this row: functionName over F4:F and G4:G down to lastRow, then F minus G.</summary>
