@@ -123,7 +123,7 @@ Public Class Verifier2_2_1
                     Continue For
                 End If
 
-                If targetStop.SchemeColor.Val.InnerText <> answerStop.SchemeColor.Val.InnerText Then
+                If targetStop.SchemeColor Is Nothing OrElse targetStop.SchemeColor.Val.InnerText <> answerStop.SchemeColor.Val.InnerText Then
                     Continue For
                 End If
                 ' The stop elements themselves are passed in, and the first modifier of type T is

@@ -50,6 +50,9 @@ Public Class Verifier2_3_2
            Dim workTables1 As List(Of Table) = WorkDocument.GetTables(sheetIndex)
            workTable = workTables1.FirstOrDefault(Function(t) t.Reference.Value.Equals(PracticeTargetAddress))
        End If
+       If workTable Is Nothing Then
+           Return False
+       End If
 
        Dim answerTables As List(Of Table) = AnswerDocument.GetTables(answerSheetIndex)
        ' In real mode the answer side always uses A3:G24, whichever range the work table has.

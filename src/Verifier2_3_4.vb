@@ -66,6 +66,9 @@ Public Class Verifier2_3_4
            If workColumn Is Nothing AndAlso answerColumn.TotalsRowFunction IsNot Nothing Then
                Return False
            End If
+           If workColumn Is Nothing Then
+               Continue For
+           End If
            '列ごとの行集計表示の比較
            If Not IsSameVal_OpenXmlSimpleType(answerColumn.TotalsRowLabel, workColumn.TotalsRowLabel, Nothing) Then
                Return False
@@ -75,7 +78,7 @@ Public Class Verifier2_3_4
                ' For the two training columns, a function that differs from the answer still
                ' passes if it is countNums.
                If workColumn.Name.Value.Equals(BasicTraining) OrElse workColumn.Name.Value.Equals(AppliedTraining) Then
-                   If Not workColumn.TotalsRowFunction.Value = TotalsRowFunctionValues.CountNumbers Then
+                   If workColumn.TotalsRowFunction Is Nothing OrElse Not workColumn.TotalsRowFunction.Value = TotalsRowFunctionValues.CountNumbers Then
                        Return False
                    End If
                Else

@@ -43,6 +43,9 @@ Public Class Verifier2_4_1
             Dim ws As RadarChartSeries = workSeries(i)
             Dim [as] As RadarChartSeries = answerSeries(i)
             ' 系列名の比較
+            If ws.SeriesText Is Nothing OrElse ws.SeriesText.StringReference Is Nothing Then
+                Return False
+            End If
             If ws.SeriesText.StringReference.Formula.InnerText <> [as].SeriesText.StringReference.Formula.InnerText Then
                 Return False
             End If

@@ -18,6 +18,9 @@ Public Class Verifier2_4_2
 
         Dim answerCharts As List(Of Chart) = AnswerDocument.GetCharts(answerSheetIndex)
         Dim answerChart As Chart = answerCharts.FirstOrDefault(Function(c) c.Descendants(Of RadarChart).Count <> 0)
+        If workChart Is Nothing Then
+            Return False
+        End If
 
         If IsSameGraphTitle(workChart, answerChart) = False Then
             Return False
@@ -38,6 +41,9 @@ Public Class Verifier2_4_2
         ' A chart with no title matches only an answer chart with no title.
         If workTitle Is Nothing AndAlso answerTitle Is Nothing Then
             Return True
+        End If
+        If workTitle Is Nothing OrElse answerTitle Is Nothing Then
+            Return False
         End If
 
         Dim paragraph As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Paragraph) = workTitle.Descendants(Of DocumentFormat.OpenXml.Drawing.Paragraph)()

@@ -23,7 +23,7 @@ Public Class Verifier2_4_4
 
 		
 		' すでにテキストボックスが存在する. 文字列をチェックする
-		If workChart.ChartDrawingPart Is Nothing Then Return False
+		If workChart Is Nothing OrElse workChart.ChartDrawingPart Is Nothing Then Return False
 		' An empty user-shape list, or one with no relative anchors, fails because there is no
 		' text box to compare.
 		If workChart.ChartDrawingPart.UserShapes.Count = 0 Then Return False

@@ -119,6 +119,8 @@ Public Class Chapter2Tests
         Dim answer = WithDrawing(Guide(), GradientTextBox("5400000"))
         Assert.True(Check(Of Verifier2_2_1)(WithDrawing(Guide(), GradientTextBox("5400000")), answer))
         Assert.False(Check(Of Verifier2_2_1)(WithDrawing(Guide(), GradientTextBox("0")), answer))
+        ' A stop in an RGB colour matches no stop in a theme colour.
+        Assert.False(Check(Of Verifier2_2_1)(WithDrawing(Guide(), GradientTextBox("5400000").Replace("<a:schemeClr val=""accent1""/>", "<a:srgbClr val=""4472C4""/>")), answer))
         ' The answer's sheet is found in the answer, wherever the work's stands.
         Dim withCover = WithDrawing(Guide(Sub(ws) ws.Workbook.AddWorksheet("表紙")), GradientTextBox("5400000"))
         Assert.True(Check(Of Verifier2_2_1)(FirstSheetLast(withCover), withCover))
@@ -130,7 +132,8 @@ Public Class Chapter2Tests
         Assert.True(Check(Of Verifier2_2_2)(Guide(), answer))
         Assert.False(Check(Of Verifier2_2_2)(Guide(Sub(ws) ws.Cell("B7").Style.Font.Bold = False), answer))
         Assert.False(Check(Of Verifier2_2_2)(Guide(Sub(ws) ws.Cell("C6").Style.Font.Bold = True), answer))
-        Dim withCover = Guide(Sub(ws) ws.Workbook.AddWorksheet("表紙"))
+        ' The cover's A6 is bold and 案内's is not: the answer's A6 is read on the answer's 案内.
+        Dim withCover = Guide(Sub(ws) ws.Workbook.AddWorksheet("表紙").Cell("A6").Style.Font.Bold = True)
         Assert.True(Check(Of Verifier2_2_2)(FirstSheetLast(withCover), withCover))
     End Sub
 
@@ -208,6 +211,7 @@ Public Class Chapter2Tests
         Dim realAnswer = Trainees(24, Sub(t) t.EmphasizeLastColumn = True)
         Assert.True(Check(Of Verifier2_3_2)(Trainees(change:=Sub(t) t.EmphasizeLastColumn = True), realAnswer, real:=True))
         Assert.False(Check(Of Verifier2_3_2)(Trainees(24), realAnswer, real:=True))
+        Assert.False(Check(Of Verifier2_3_2)(Sheet("研修受講者"), realAnswer, real:=True))
     End Sub
 
     ''' <summary>The trainees' rows in descending order of number, with or without the table's sort state.</summary>
@@ -232,13 +236,14 @@ Public Class Chapter2Tests
         Assert.False(Check(Of Verifier2_3_3)(Trainees(24), SortedTrainees(24, True), real:=True))
     End Sub
 
-    ''' <summary>The trainees' table with a total row: a label in 氏名, this function in 基礎研修 and a sum in 評価.</summary>
-    Private Shared Function TraineesTotal(ByVal training As XLTotalsRowFunction, ByVal grade As XLTotalsRowFunction) As IO.FileInfo
+    ''' <summary>The trainees' table with a total row: a label in 氏名, this function in 基礎研修 and a sum in 評価; 備考 under this name.</summary>
+    Private Shared Function TraineesTotal(ByVal training As XLTotalsRowFunction, ByVal grade As XLTotalsRowFunction, Optional ByVal note As String = "備考") As IO.FileInfo
         Return Trainees(change:=Sub(t)
                                     t.ShowTotalsRow = True
                                     t.Field("氏名").TotalsRowLabel = "合計"
                                     t.Field("基礎研修").TotalsRowFunction = training
                                     t.Field("評価").TotalsRowFunction = grade
+                                    t.Field("備考").Name = note
                                 End Sub)
     End Function
 
@@ -247,6 +252,9 @@ Public Class Chapter2Tests
         Dim answer = TraineesTotal(XLTotalsRowFunction.Count, XLTotalsRowFunction.Sum)
         Assert.True(Check(Of Verifier2_3_4)(TraineesTotal(XLTotalsRowFunction.CountNumbers, XLTotalsRowFunction.Sum), answer))
         Assert.False(Check(Of Verifier2_3_4)(TraineesTotal(XLTotalsRowFunction.Count, XLTotalsRowFunction.Average), answer))
+        ' A renamed column that has no total passes; a training column without a function fails.
+        Assert.True(Check(Of Verifier2_3_4)(TraineesTotal(XLTotalsRowFunction.Count, XLTotalsRowFunction.Sum, "メモ"), answer))
+        Assert.False(Check(Of Verifier2_3_4)(TraineesTotal(XLTotalsRowFunction.None, XLTotalsRowFunction.Sum), answer))
     End Sub
 
     ' 2-4: ランキング分析 with a radar chart.
@@ -262,12 +270,12 @@ Public Class Chapter2Tests
         Return "<a:p><a:r><a:t>" & text & "</a:t></a:r></a:p>"
     End Function
 
-    ''' <summary>The sheet with a radar chart of these series under this title (paragraphs), and these cdr: user shapes on it.</summary>
+    ''' <summary>The sheet with a radar chart of these series under this title (paragraphs; Nothing: no title), and these cdr: user shapes on it.</summary>
     Private Shared Function Ranking(ByVal series As String, Optional ByVal title As String = "<a:p><a:r><a:t>科目別</a:t></a:r></a:p>", Optional ByVal userShapes As String = Nothing) As IO.FileInfo
         Return Edit(Sheet("ランキング分析", Sub(ws) ws.Cell("B3").Value = "1位"),
                     Sub(d)
                         AddDrawing(d, 0, Anchor(0, 0, 6, 15, ChartFrame("{chart0}")),
-                                   "<c:chart><c:title><c:tx><c:rich><a:bodyPr/>" & title & "</c:rich></c:tx></c:title><c:plotArea><c:radarChart><c:radarStyle val=""marker""/>" & series & "</c:radarChart></c:plotArea></c:chart>")
+                                   "<c:chart>" & If(title Is Nothing, "", "<c:title><c:tx><c:rich><a:bodyPr/>" & title & "</c:rich></c:tx></c:title>") & "<c:plotArea><c:radarChart><c:radarStyle val=""marker""/>" & series & "</c:radarChart></c:plotArea></c:chart>")
                         If userShapes Is Nothing Then Return
                         d.WorkbookPart.WorksheetParts.First().DrawingsPart.ChartParts.First().AddNewPart(Of ChartDrawingPart)().UserShapes = New DocumentFormat.OpenXml.Drawing.Charts.UserShapes(
                             "<c:userShapes xmlns:c=""http://schemas.openxmlformats.org/drawingml/2006/chart"" xmlns:cdr=""http://schemas.openxmlformats.org/drawingml/2006/chartDrawing"" " &
@@ -282,6 +290,10 @@ Public Class Chapter2Tests
         Dim answer = Ranking(TwoSeries)
         Assert.True(Check(Of Verifier2_4_1)(Ranking(TwoSeries), answer))
         Assert.False(Check(Of Verifier2_4_1)(Ranking(Series(0, "accent1") & Series(1, "accent2", "ランキング分析!$C$4:$F$4")), answer))
+        ' A series with no name, or a typed one, has no name reference.
+        Dim nameReference = "<c:strRef><c:f>ランキング分析!$B$4</c:f></c:strRef>"
+        Assert.False(Check(Of Verifier2_4_1)(Ranking(Series(0, "accent1") & Series(1, "accent2").Replace("<c:tx>" & nameReference & "</c:tx>", "")), answer))
+        Assert.False(Check(Of Verifier2_4_1)(Ranking(Series(0, "accent1") & Series(1, "accent2").Replace(nameReference, "<c:v>2位</c:v>")), answer))
     End Sub
 
     <Fact>
@@ -289,6 +301,9 @@ Public Class Chapter2Tests
         Dim answer = Ranking(TwoSeries, Paragraph("科目別") & Paragraph("ランキング"))
         Assert.True(Check(Of Verifier2_4_2)(Ranking(TwoSeries, Paragraph("科目別") & Paragraph("ランキング")), answer))
         Assert.False(Check(Of Verifier2_4_2)(Ranking(TwoSeries, Paragraph("科目別ランキング")), answer))
+        ' No title, or no chart at all, fails.
+        Assert.False(Check(Of Verifier2_4_2)(Ranking(TwoSeries, Nothing), answer))
+        Assert.False(Check(Of Verifier2_4_2)(Sheet("ランキング分析"), answer))
     End Sub
 
     <Fact>
@@ -314,6 +329,7 @@ Public Class Chapter2Tests
         Assert.True(Check(Of Verifier2_4_4)(Ranking(TwoSeries, userShapes:=ChartTextBox("<a:rPr lang=""ja-JP""/>")), answer))
         Assert.False(Check(Of Verifier2_4_4)(Ranking(TwoSeries, userShapes:=ChartTextBox("<a:rPr lang=""ja-JP""><a:solidFill><a:srgbClr val=""FF0000""/></a:solidFill></a:rPr>")), answer))
         Assert.False(Check(Of Verifier2_4_4)(Ranking(TwoSeries), answer))
+        Assert.False(Check(Of Verifier2_4_4)(Sheet("ランキング分析"), answer))
     End Sub
 
     ' 2-5: 請求書 with F16's formula, a print area, margins and a tab colour.
