@@ -153,7 +153,9 @@ Public Class Verifier5_4_4
 
         Dim xml As New XmlDocument()
         ' The part stream is parsed afresh on every call.
-        xml.Load(openXmlPart.GetStream())
+        Using stream = openXmlPart.GetStream()
+            xml.Load(stream)
+        End Using
 
         Dim o As New List(Of T)
         Dim lstNodes As XmlNodeList = xml.GetElementsByTagName(tagName)
@@ -192,7 +194,9 @@ Public Class Verifier5_4_4
         Dim xml As New XmlDocument()
         ' The returned XmlNodeList stays tied to this XmlDocument, which is not kept anywhere
         ' else.
-        xml.Load(openXmlPart.GetStream())
+        Using stream = openXmlPart.GetStream()
+            xml.Load(stream)
+        End Using
 
         ' Create XmlNodeList from the 'xml' object
         Dim xmlNodeList As XmlNodeList = xml.GetElementsByTagName(tagName)
@@ -295,9 +299,9 @@ Public Class Verifier5_4_4
 
         For Each kvpWorkDictionary As KeyValuePair(Of String, String) In workDictionary
             Dim workKeyValue As KeyValuePair(Of String, String) = kvpWorkDictionary
-            ' The indexer throws if the answer lacks the key. The check below only stops an empty
-            ' value.
-            Dim answerVal As String = answerDictionary(workKeyValue.Key)
+            ' A key that the answer lacks gives Nothing, which the check below stops as it does an
+            ' empty value.
+            Dim answerVal As String = If(answerDictionary.ContainsKey(workKeyValue.Key), answerDictionary(workKeyValue.Key), Nothing)
 
             If String.IsNullOrEmpty(answerVal) Then
                 Return False
@@ -720,6 +724,9 @@ Public Class Verifier5_5_5
         ' series are not checked.
         Dim workAxisData = workChart.Descendants(Of DocumentFormat.OpenXml.Drawing.Charts.CategoryAxisData)().FirstOrDefault()
         Dim answerAxisData = answerChart.Descendants(Of DocumentFormat.OpenXml.Drawing.Charts.CategoryAxisData)().FirstOrDefault()
+        If workAxisData Is Nothing OrElse workAxisData.StringReference Is Nothing Then
+            Return False
+        End If
         Dim workFormulaText As String = workAxisData.StringReference.Formula.Text
         Dim answerFormulaText As String = answerAxisData.StringReference.Formula.Text
 

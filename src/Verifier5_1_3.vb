@@ -192,12 +192,15 @@ Public Class Verifier5_1_3
         Dim workCategoryAxisData As CategoryAxisData = work.Elements(Of CategoryAxisData)().FirstOrDefault()
         Dim answerCategoryAxisData As CategoryAxisData = answer.Elements(Of CategoryAxisData)().FirstOrDefault()
 
-        Dim workStringReference As StringReference = workCategoryAxisData.StringReference
-        Dim answerStringReference As StringReference = answerCategoryAxisData.StringReference
+        Dim workStringReference As StringReference = workCategoryAxisData?.StringReference
+        Dim answerStringReference As StringReference = answerCategoryAxisData?.StringReference
 
         ' StringReferenceが無い場合
         If workStringReference Is Nothing AndAlso answerStringReference Is Nothing Then
             Return True
+        End If
+        If workStringReference Is Nothing OrElse answerStringReference Is Nothing Then
+            Return False
         End If
 
         ' Formulaが異なっていた場合、falseを返す

@@ -127,6 +127,9 @@ Public Class Verifier5_2_4
 
                             ' 指定の色が設定されているか検証する
                             If conditionalFormattingRule_Answer.FormatId IsNot Nothing Then
+                                If conditionalFormattingRule.FormatId Is Nothing Then
+                                    Return False
+                                End If
                                 ' FormatId is an index into the stylesheet's differential formats
                                 ' of each workbook.
                                 Dim dx_ As DocumentFormat.OpenXml.Spreadsheet.DifferentialFormat = WorkDocument.GetDifferentialFormat(CInt(conditionalFormattingRule.FormatId.Value))
@@ -158,7 +161,7 @@ Public Class Verifier5_2_4
 
                                 ' フォントの色が正しく設定されているか検証する
                                 If Not IsSameCellFontColor(font_, font_Answer) Then
-                                    If Not font_.Color.Rgb.Value.Equals(expectedFontColor) Then
+                                    If Not expectedFontColor.Equals(font_?.Color?.Rgb?.Value) Then
                                         Return False
                                     End If
                                 End If

@@ -29,6 +29,9 @@ Public Class Verifier5_3_2
         Dim tables_Answer As List(Of DocumentFormat.OpenXml.Spreadsheet.Table) = AnswerDocument.GetTables(answerSheetIndex)
         Dim table_Answer As DocumentFormat.OpenXml.Spreadsheet.Table =
             tables_Answer.FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))
+        If table Is Nothing Then
+            Return False
+        End If
 
         ' 列数に違いがあればfalse
         If Not IsSameVal_OpenXmlSimpleType(table.TableColumns.Count, table_Answer.TableColumns.Count) Then

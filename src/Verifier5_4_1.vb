@@ -92,6 +92,10 @@ Public Class Verifier5_4_1
             Return True
         End If
 
+        If IsExistEither(workTitle, answerTitle) Then
+            Return False
+        End If
+
         Dim workParagraphs = workTitle.Descendants(Of Paragraph)()
         Dim answerParagraphs = answerTitle.Descendants(Of Paragraph)()
 

@@ -63,6 +63,7 @@ Public Class Verifier5_4_3
         Dim workTitle = workChart.Title
         Dim answerTitle = answerChart.Title
         If Nothing Is workTitle AndAlso Nothing Is answerTitle Then Return True
+        If IsExistEither(workTitle, answerTitle) Then Return False
 
         Dim workParagraphs As IEnumerable(Of Paragraph) = workTitle.Descendants(Of Paragraph)()
         Dim answerParagrapy As IEnumerable(Of Paragraph) = answerTitle.Descendants(Of Paragraph)()
@@ -121,6 +122,7 @@ Public Class Verifier5_4_3
         Dim answerDatalabels As DataLabels = answerChartGroup.Elements(Of DataLabels).FirstOrDefault
         ' VaryColors decides whether each slice gets its own colour, so it must match the answer.
         If Not IsSameVal_OpenXmlSimpleType(workChartGroup.VaryColors.Val, answerChartGroup.VaryColors.Val) Then Return False
+        If Not IsSameDataLables(workDatalabels, answerDatalabels) Then Return False
 
         Dim workPieSeries As PieChartSeries = workChartGroup.Elements(Of PieChartSeries).FirstOrDefault
         Dim answerPieSeries As PieChartSeries = answerChartGroup.Elements(Of PieChartSeries).FirstOrDefault

@@ -128,6 +128,7 @@ Public Class Chapter5ATests
         Assert.True(Check(Of Verifier5_2_4)(Scores(Sub(ws) TopRules(ws, 5, XLColor.FromHtml("#9C6500"))), answer))
         Assert.False(Check(Of Verifier5_2_4)(Scores(Sub(ws) TopRules(ws, 3, XLColor.Red)), answer))
         Assert.False(Check(Of Verifier5_2_4)(Scores(Sub(ws) TopRules(ws, 5, XLColor.Blue)), answer))
+        Assert.False(Check(Of Verifier5_2_4)(Scores(Sub(ws) TopRules(ws, 5, XLColor.FromTheme(XLThemeColor.Accent1))), answer))
     End Sub
 
     <Fact>
@@ -191,6 +192,8 @@ Public Class Chapter5ATests
         Dim answer = History()
         Assert.True(Check(Of Verifier5_3_2)(History(), answer))
         Assert.False(Check(Of Verifier5_3_2)(History(change:=Sub(ws) ws.Cell("C4").Value = "日付"), answer))
+        ' A table over another range.
+        Assert.False(Check(Of Verifier5_3_2)(History("G"), answer))
     End Sub
 
     <Fact>

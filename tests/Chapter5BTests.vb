@@ -28,12 +28,18 @@ Public Class Chapter5BTests
         Return ChartBook("売上集計", If(find = "", Pie, Pie.Replace(find, replacement)))
     End Function
 
+    ''' <summary>The pie chart without its title.</summary>
+    Private Shared Function Untitled() As IO.FileInfo
+        Return PieBook(Text.RegularExpressions.Regex.Match(Pie, "<c:title>.*</c:title>").Value)
+    End Function
+
     <Fact>
     Public Sub Verifier5_4_1_ComparesLegendPlotAreaAndTitle()
         Dim answer = PieBook()
         Assert.True(Check(Of Verifier5_4_1)(PieBook(), answer))
         Assert.False(Check(Of Verifier5_4_1)(PieBook("legendPos val=""r""", "legendPos val=""b"""), answer))
         Assert.False(Check(Of Verifier5_4_1)(PieBook("<c:v>西", "<c:v>南"), answer))
+        Assert.False(Check(Of Verifier5_4_1)(Untitled(), answer))
     End Sub
 
     <Fact>
@@ -49,6 +55,8 @@ Public Class Chapter5BTests
         Assert.True(Check(Of Verifier5_4_3)(PieBook("legendPos val=""r""", "legendPos val=""b"""), answer))
         Assert.False(Check(Of Verifier5_4_3)(PieBook("rotX val=""30""", "rotX val=""20"""), answer))
         Assert.False(Check(Of Verifier5_4_3)(PieBook(">売上<", ">売上高<"), answer))
+        Assert.False(Check(Of Verifier5_4_3)(Untitled(), answer))
+        Assert.False(Check(Of Verifier5_4_3)(PieBook("showVal val=""1""", "showVal val=""0"""), answer))
     End Sub
 
     ' 5-4-4: a chartex (pareto) chart on 返品理由, whose data Excel keeps in the defined names _xlchart.v1.*.
@@ -79,6 +87,8 @@ Public Class Chapter5BTests
         Assert.True(Check(Of Verifier5_4_4)(ChartExBook(ChartEx, Values), answer))
         Assert.False(Check(Of Verifier5_4_4)(ChartExBook(ChartEx, "返品理由!$C$2:$C$6"), answer))
         Assert.False(Check(Of Verifier5_4_4)(ChartExBook(ChartEx.Replace("paretoLine", "boxWhisker"), Values), answer))
+        ' The answer names the series without a reference.
+        Assert.False(Check(Of Verifier5_4_4)(answer, ChartExBook(ChartEx.Replace("<cx:f>_xlchart.v1.1</cx:f>", ""), Values)))
     End Sub
 
     <Fact>
@@ -143,6 +153,8 @@ Public Class Chapter5BTests
         Assert.True(Check(Of Verifier5_5_5)(BarBook("bar3DChart", "(来客数集計!$A$4:$A$7,来客数集計!$A$9:$A$11)", "(来客数集計!$C$4:$C$7,来客数集計!$C$9:$C$11)"), answer))
         Assert.False(Check(Of Verifier5_5_5)(BarBook("bar3DChart", "来客数集計!$A$4:$A$11", "来客数集計!$B$4:$B$11"), answer))
         Assert.False(Check(Of Verifier5_5_5)(BarBook("barChart", "来客数集計!$A$4:$A$11", "来客数集計!$C$4:$C$11"), answer))
+        ' Numbers as categories.
+        Assert.False(Check(Of Verifier5_5_5)(ChartBook("店舗別集計グラフ", "<c:chart><c:plotArea><c:bar3DChart><c:ser><c:cat><c:numRef><c:f>来客数集計!$B$4:$B$11</c:f></c:numRef></c:cat></c:ser></c:bar3DChart></c:plotArea></c:chart>"), answer))
     End Sub
 
     <Fact>
