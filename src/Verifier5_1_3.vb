@@ -167,6 +167,9 @@ Public Class Verifier5_1_3
     Private Function IsSameSeriesText(ByVal work As BarChartSeries, ByVal answer As BarChartSeries) As Boolean
 
         ' SeriesTextのスタイル設定部分(StringReference)が異なっていた場合、falseを返す
+        If work.SeriesText?.StringReference Is Nothing Then
+            Return False
+        End If
         Dim workSeriesText As String = work.SeriesText.StringReference.Formula.InnerText
         Dim answerSeriesText As String = answer.SeriesText.StringReference.Formula.InnerText
         If Not workSeriesText.Equals(answerSeriesText) Then

@@ -69,6 +69,8 @@ Public Class Chapter5ATests
         Assert.False(Check(Of Verifier5_1_3)(BarChart("bar"), answer))
         ' One chart only.
         Assert.False(Check(Of Verifier5_1_3)(BarChart("col", anchors:=2), answer))
+        ' A series named without a cell (no header chosen).
+        Assert.False(Check(Of Verifier5_1_3)(Edit(answer, Sub(d) d.WorkbookPart.WorksheetParts.Single(Function(p) p.DrawingsPart IsNot Nothing).DrawingsPart.ChartParts.Single().ChartSpace.Descendants(Of DocumentFormat.OpenXml.Drawing.Charts.SeriesText)().Single().Remove()), answer))
     End Sub
 
     ''' <summary>Rules that colour the top items of B4:B23 and C4:C23, in place of any others.</summary>
