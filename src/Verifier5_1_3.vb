@@ -167,6 +167,9 @@ Public Class Verifier5_1_3
     Private Function IsSameSeriesText(ByVal work As BarChartSeries, ByVal answer As BarChartSeries) As Boolean
 
         ' SeriesTextのスタイル設定部分(StringReference)が異なっていた場合、falseを返す
+        If work.SeriesText?.StringReference Is Nothing Then
+            Return False
+        End If
         Dim workSeriesText As String = work.SeriesText.StringReference.Formula.InnerText
         Dim answerSeriesText As String = answer.SeriesText.StringReference.Formula.InnerText
         If Not workSeriesText.Equals(answerSeriesText) Then
@@ -192,12 +195,15 @@ Public Class Verifier5_1_3
         Dim workCategoryAxisData As CategoryAxisData = work.Elements(Of CategoryAxisData)().FirstOrDefault()
         Dim answerCategoryAxisData As CategoryAxisData = answer.Elements(Of CategoryAxisData)().FirstOrDefault()
 
-        Dim workStringReference As StringReference = workCategoryAxisData.StringReference
-        Dim answerStringReference As StringReference = answerCategoryAxisData.StringReference
+        Dim workStringReference As StringReference = workCategoryAxisData?.StringReference
+        Dim answerStringReference As StringReference = answerCategoryAxisData?.StringReference
 
         ' StringReferenceが無い場合
         If workStringReference Is Nothing AndAlso answerStringReference Is Nothing Then
             Return True
+        End If
+        If workStringReference Is Nothing OrElse answerStringReference Is Nothing Then
+            Return False
         End If
 
         ' Formulaが異なっていた場合、falseを返す

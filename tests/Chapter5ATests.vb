@@ -69,6 +69,8 @@ Public Class Chapter5ATests
         Assert.False(Check(Of Verifier5_1_3)(BarChart("bar"), answer))
         ' One chart only.
         Assert.False(Check(Of Verifier5_1_3)(BarChart("col", anchors:=2), answer))
+        ' A series named without a cell (no header chosen).
+        Assert.False(Check(Of Verifier5_1_3)(Edit(answer, Sub(d) d.WorkbookPart.WorksheetParts.Single(Function(p) p.DrawingsPart IsNot Nothing).DrawingsPart.ChartParts.Single().ChartSpace.Descendants(Of DocumentFormat.OpenXml.Drawing.Charts.SeriesText)().Single().Remove()), answer))
     End Sub
 
     ''' <summary>Rules that colour the top items of B4:B23 and C4:C23, in place of any others.</summary>
@@ -128,6 +130,7 @@ Public Class Chapter5ATests
         Assert.True(Check(Of Verifier5_2_4)(Scores(Sub(ws) TopRules(ws, 5, XLColor.FromHtml("#9C6500"))), answer))
         Assert.False(Check(Of Verifier5_2_4)(Scores(Sub(ws) TopRules(ws, 3, XLColor.Red)), answer))
         Assert.False(Check(Of Verifier5_2_4)(Scores(Sub(ws) TopRules(ws, 5, XLColor.Blue)), answer))
+        Assert.False(Check(Of Verifier5_2_4)(Scores(Sub(ws) TopRules(ws, 5, XLColor.FromTheme(XLThemeColor.Accent1))), answer))
     End Sub
 
     <Fact>
@@ -191,6 +194,8 @@ Public Class Chapter5ATests
         Dim answer = History()
         Assert.True(Check(Of Verifier5_3_2)(History(), answer))
         Assert.False(Check(Of Verifier5_3_2)(History(change:=Sub(ws) ws.Cell("C4").Value = "日付"), answer))
+        ' A table over another range.
+        Assert.False(Check(Of Verifier5_3_2)(History("G"), answer))
     End Sub
 
     <Fact>
