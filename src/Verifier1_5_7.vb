@@ -88,8 +88,8 @@ Public Class Verifier1_5_7
         Dim wdesc As OpenXmlAttribute = workNonVisualGraphicFrameProperties.NonVisualDrawingProperties.GetAttributes().FirstOrDefault(Function(a) a.LocalName.Equals("descr"))
         Dim adesc As OpenXmlAttribute = ansNonVisualGraphicFrameProperties.NonVisualDrawingProperties.GetAttributes().FirstOrDefault(Function(a) a.LocalName.Equals("descr"))
 
-        ' A chart that has both title and descr set fails this check.
-        If wtitle.Value IsNot Nothing AndAlso wdesc.Value IsNot Nothing Then
+        ' A chart that has neither title nor descr set fails this check.
+        If wtitle.Value Is Nothing AndAlso wdesc.Value Is Nothing Then
             Return False
         End If
 
@@ -98,7 +98,8 @@ Public Class Verifier1_5_7
                 Return False
             End If
         ElseIf Not IsExistEither(wdesc.LocalName, atitle.LocalName) Then
-            If Not wdesc.Value.Equals(atitle.Value) Then
+            ' The description matches the answer's description, or its title when it has none.
+            If Not wdesc.Value.Equals(If(adesc.Value, atitle.Value)) Then
                 Return False
             End If
         Else

@@ -53,6 +53,9 @@ Public Class Verifier1_7_3
 
         Dim workTableList = WorkDocument.GetTables(sheetIndex)
         Dim work = workTableList.FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))
+        If work Is Nothing Then
+            Return False
+        End If
 
         Dim answerTableList = AnswerDocument.GetTables(answerSheetIndex)
         Dim answer = answerTableList.FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))

@@ -126,6 +126,9 @@ Public Class Verifier1_7_4
 
         Dim workTableList = WorkDocument.GetTables(sheetIndex)
         Dim work = workTableList.FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))
+        If work Is Nothing Then
+            Return False
+        End If
 
         Dim answerTableList = AnswerDocument.GetTables(answerSheetIndex)
         Dim answer = answerTableList.FirstOrDefault(Function(t) t.Reference.Value.Equals(TargetAddress))
@@ -151,12 +154,15 @@ Public Class Verifier1_7_4
         ' If the column has no data cell style, or a different one from the answer's, the
         ' percent format must come from the differential format at index DataFormatId. Only
         ' its first NumberingFormat is compared.
-        If windair.DataCellStyle Is Nothing OrElse Not windair.DataCellStyle.Value.Equals(answerdair.DataCellStyle.Value) Then
+        If windair.DataCellStyle Is Nothing OrElse Not windair.DataCellStyle.Value.Equals(answerdair.DataCellStyle?.Value) Then
 
+            If windair.DataFormatId Is Nothing Then
+                Return False
+            End If
             Dim dxf = workStylesheet.DifferentialFormats.Elements(Of DifferentialFormat)().ElementAtOrDefault(CInt(CUInt(windair.DataFormatId)))
             Dim nf = dxf.Elements(Of NumberingFormat).FirstOrDefault
 
-            If Not ExpectedPercentFormats.Contains(nf.FormatCode.Value) Then
+            If nf Is Nothing OrElse Not ExpectedPercentFormats.Contains(nf.FormatCode.Value) Then
                 Return False
             End If
 
@@ -167,7 +173,7 @@ Public Class Verifier1_7_4
             Dim dxf = workStylesheet.DifferentialFormats.Elements(Of DifferentialFormat)().ElementAtOrDefault(CInt(CUInt(windair.DataFormatId)))
             Dim nf = dxf.Elements(Of NumberingFormat).FirstOrDefault
 
-            If Not ExpectedPercentFormats.Contains(nf.FormatCode.Value) Then
+            If nf Is Nothing OrElse Not ExpectedPercentFormats.Contains(nf.FormatCode.Value) Then
                 Return False
             End If
 
@@ -184,8 +190,8 @@ Public Class Verifier1_7_4
 
             ' The column-level differential format is checked first, and its first
             ' NumberingFormat must be in the accepted list.
-            Dim dxf = workStylesheet.DifferentialFormats.Elements(Of DifferentialFormat)().ElementAtOrDefault(CInt(CUInt(workColumn.DataFormatId)))
-            Dim nf = dxf.Elements(Of NumberingFormat).FirstOrDefault
+            Dim dxf = If(workColumn.DataFormatId Is Nothing, Nothing, workStylesheet.DifferentialFormats.Elements(Of DifferentialFormat)().ElementAtOrDefault(CInt(CUInt(workColumn.DataFormatId))))
+            Dim nf = dxf?.Elements(Of NumberingFormat).FirstOrDefault
 
             ' A column-level format that is accepted passes the column without any per-cell
             ' check.

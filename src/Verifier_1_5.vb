@@ -147,12 +147,12 @@ Public Class Verifier1_5_4
             Return False
         End If
 
-        ' The colour must be set directly on that run as a solid fill. A run without one
-        ' fails.
+        ' The colour must be set directly on that run as a solid fill of an RGB colour. A run
+        ' without one fails.
         Dim workSolidFill As DrawingML.SolidFill = workRun.RunProperties.GetFirstChild(Of DrawingML.SolidFill)()
         Dim answerSolidFill As DrawingML.SolidFill = answerRun.RunProperties.GetFirstChild(Of DrawingML.SolidFill)()
         '塗りつぶし要素が存在しない場合 ⇒ 不正解
-        If workSolidFill Is Nothing Then
+        If workSolidFill Is Nothing OrElse workSolidFill.RgbColorModelHex Is Nothing Then
             Return False
         End If
         'RGB カラーモデル16 進数バイナリが一致しない場合 ⇒ 不正解

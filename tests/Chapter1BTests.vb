@@ -99,6 +99,13 @@ Public Class Chapter1BTests
         Assert.False(Check(Of Verifier1_5_4)(SalesBook(), answer))
         ' The chart sheet is found in each book by its name.
         Assert.True(Check(Of Verifier1_5_4)(FirstSheetLast(answer), answer))
+        ' A theme colour is not the answer's RGB colour.
+        Dim themed = Edit(answer, Sub(d)
+            With d.WorkbookPart.ChartsheetParts.First().DrawingsPart.ChartParts.First().ChartDrawingPart.UserShapes
+                .InnerXml = .InnerXml.Replace("srgbClr val=""FF0000""", "schemeClr val=""accent2""")
+            End With
+        End Sub)
+        Assert.False(Check(Of Verifier1_5_4)(themed, answer))
     End Sub
 
     <Fact>
@@ -131,9 +138,11 @@ Public Class Chapter1BTests
     Public Sub Verifier1_5_7_ComparesTheAlternativeTextsOfChartAndTable()
         Dim answer = AltTextBook("title=""売上グラフ""", "移動店舗")
         Assert.True(Check(Of Verifier1_5_7)(AltTextBook("title=""売上グラフ""", "移動店舗"), answer))
-        ' The chart's text may stand in its description instead, but not in both.
+        ' The chart's text may stand in its description instead, or in both.
         Assert.True(Check(Of Verifier1_5_7)(AltTextBook("descr=""売上グラフ""", "移動店舗"), answer))
-        Assert.False(Check(Of Verifier1_5_7)(AltTextBook("title=""売上グラフ"" descr=""売上グラフ""", "移動店舗"), answer))
+        Assert.True(Check(Of Verifier1_5_7)(AltTextBook("title=""売上グラフ"" descr=""売上グラフ""", "移動店舗"), answer))
+        ' A description is compared with the answer's own, when it has one.
+        Assert.True(Check(Of Verifier1_5_7)(AltTextBook("descr=""店舗別""", "移動店舗"), AltTextBook("title=""売上グラフ"" descr=""店舗別""", "移動店舗")))
         Assert.False(Check(Of Verifier1_5_7)(AltTextBook("title=""グラフ""", "移動店舗"), answer))
         Assert.False(Check(Of Verifier1_5_7)(AltTextBook("title=""売上グラフ""", "店舗"), answer))
     End Sub
@@ -254,6 +263,8 @@ Public Class Chapter1BTests
         Dim answer = SaleBook()
         Assert.True(Check(Of Verifier1_7_3)(SaleBook(formula:="(1-セール商品一覧[[#This Row],[割引率]])*セール商品一覧[[#This Row],[定価]]"), answer))
         Assert.False(Check(Of Verifier1_7_3)(SaleBook(formula:="セール商品一覧[[#This Row],[定価]]*0.8"), answer))
+        ' No table over A4:H26.
+        Assert.False(Check(Of Verifier1_7_3)(Sheet("セール商品リスト"), answer))
     End Sub
 
     <Fact>
@@ -263,6 +274,17 @@ Public Class Chapter1BTests
         Assert.False(Check(Of Verifier1_7_4)(SaleBook(percent:="0.0%"), answer))
         ' The formats are right but the header G4 was restyled.
         Assert.False(Check(Of Verifier1_7_4)(SaleBook(change:=Sub(ws) ws.Cell("G4").Style.Font.Italic = True), answer))
+        ' No table over A4:H26.
+        Assert.False(Check(Of Verifier1_7_4)(Sheet("セール商品リスト"), answer))
+        ' The percent column without a column format, or with one that has no number format, fails;
+        ' with a cell style that the answer's column lacks, its column format counts.
+        Dim column = Function(file As IO.FileInfo, index As Integer, change As Action(Of TableColumn)) EditSheet(file, Sub(p) change(p.TableDefinitionParts.First().Table.TableColumns.Elements(Of TableColumn)().ElementAt(index)))
+        Assert.False(Check(Of Verifier1_7_4)(column(SaleBook(), 6, Sub(c) c.DataFormatId = Nothing), answer))
+        Assert.False(Check(Of Verifier1_7_4)(Edit(SaleBook(), Sub(d) d.WorkbookPart.WorkbookStylesPart.Stylesheet.DifferentialFormats.LastChild.RemoveAllChildren()), answer))
+        Assert.True(Check(Of Verifier1_7_4)(column(SaleBook(), 6, Sub(c) c.DataCellStyle = "パーセント"), answer))
+        ' A price column without a column format has its cells' formats compared.
+        Dim prices = SaleBook(change:=Sub(ws) ws.Range("F5:F26").Style.NumberFormat.Format = "#,##0")
+        Assert.True(Check(Of Verifier1_7_4)(column(prices, 5, Sub(c) c.DataFormatId = Nothing), prices))
     End Sub
 
     ' The rules of the Core members that these checkers rest on.
