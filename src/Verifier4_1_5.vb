@@ -31,7 +31,7 @@ Public Class Verifier4_1_5
             ' 1ページずつに印刷されること
             If sheetProperties.PageSetupProperties Is Nothing Then Return False
             ' Only the fit-to-page flag is checked, not the page counts for width or height.
-            If sheetProperties.PageSetupProperties.FitToPage.Value <> True Then Return False
+            If sheetProperties.PageSetupProperties.FitToPage Is Nothing OrElse sheetProperties.PageSetupProperties.FitToPage.Value <> True Then Return False
         Next
 
         Return True

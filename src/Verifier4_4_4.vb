@@ -59,8 +59,8 @@ Public Class Verifier4_4_4
     Private Function IsSameSerColor(workSer As C.LineChartSeries, answerSer As C.LineChartSeries) As Boolean
 
         'ソリッドライン　色
-        Dim workOutline As D.Outline = workSer.ChartShapeProperties.Elements(Of D.Outline).FirstOrDefault
-        Dim answerOutline As D.Outline = answerSer.ChartShapeProperties.Elements(Of D.Outline).FirstOrDefault
+        Dim workOutline As D.Outline = workSer.ChartShapeProperties?.Elements(Of D.Outline).FirstOrDefault
+        Dim answerOutline As D.Outline = answerSer.ChartShapeProperties?.Elements(Of D.Outline).FirstOrDefault
         ' Xor is True only when exactly one of the two series has no outline.
         If workOutline Is Nothing Xor answerOutline Is Nothing Then Return False
 
@@ -71,14 +71,14 @@ Public Class Verifier4_4_4
             If workSolidFill Is Nothing Xor answerSolidFill Is Nothing Then Return False
 
             If workSolidFill IsNot Nothing AndAlso answerSolidFill IsNot Nothing Then
-                If Not IsSameVal_OpenXmlSimpleType(workSolidFill.SchemeColor.Val, answerSolidFill.SchemeColor.Val) Then Return False
+                If Not IsSameVal_OpenXmlSimpleType(workSolidFill.SchemeColor?.Val, answerSolidFill.SchemeColor?.Val) Then Return False
             End If
 
         End If
 
         'マーカー
-        Dim workShapeProperty = workSer.Elements(Of C.Marker).FirstOrDefault.ChartShapeProperties
-        Dim answerShapeProperty = answerSer.Elements(Of C.Marker).FirstOrDefault.ChartShapeProperties
+        Dim workShapeProperty = workSer.Elements(Of C.Marker).FirstOrDefault?.ChartShapeProperties
+        Dim answerShapeProperty = answerSer.Elements(Of C.Marker).FirstOrDefault?.ChartShapeProperties
         ' Marker properties follow the same rule: both missing passes, one missing fails.
         If workShapeProperty Is Nothing Xor answerShapeProperty Is Nothing Then Return False
 
@@ -87,12 +87,12 @@ Public Class Verifier4_4_4
             Dim workSolidFill As D.SolidFill = workShapeProperty.Elements(Of D.SolidFill).FirstOrDefault
             Dim answerSolidFill As D.SolidFill = answerShapeProperty.Elements(Of D.SolidFill).FirstOrDefault
 
-            If Not IsSameVal_OpenXmlSimpleType(workSolidFill.SchemeColor.Val, answerSolidFill.SchemeColor.Val) Then Return False
+            If Not IsSameVal_OpenXmlSimpleType(workSolidFill?.SchemeColor?.Val, answerSolidFill?.SchemeColor?.Val) Then Return False
 
             workOutline = workShapeProperty.Elements(Of D.Outline).FirstOrDefault
             answerOutline = answerShapeProperty.Elements(Of D.Outline).FirstOrDefault
-            Dim workNoFill As D.NoFill = workOutline.Elements(Of D.NoFill).FirstOrDefault
-            Dim answerNoFill As D.NoFill = answerOutline.Elements(Of D.NoFill).FirstOrDefault
+            Dim workNoFill As D.NoFill = workOutline?.Elements(Of D.NoFill).FirstOrDefault
+            Dim answerNoFill As D.NoFill = answerOutline?.Elements(Of D.NoFill).FirstOrDefault
             ' For the marker border, only the presence or absence of a no-fill element is
             ' compared.
             If workNoFill Is Nothing Xor answerNoFill Is Nothing Then Return False

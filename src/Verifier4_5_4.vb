@@ -133,8 +133,8 @@ Public Class Verifier4_5_4
         Dim workValues As C.Values = work.Elements(Of C.Values).FirstOrDefault
         Dim answerValues As C.Values = answer.Elements(Of C.Values).FirstOrDefault
 
-        Dim workFormula As String = workValues.NumberReference.NumRefExtensionList.InnerText
-        Dim answerFormula As String = answerValues.NumberReference.NumRefExtensionList.InnerText
+        Dim workFormula As String = workValues.NumberReference.Formula.Text
+        Dim answerFormula As String = answerValues.NumberReference.Formula.Text
 
         If Not workFormula.Equals(answerFormula) Then
             Return False
@@ -147,7 +147,9 @@ Public Class Verifier4_5_4
     Private Function IsSameSeriesText(work As C.BarChartSeries, answer As C.BarChartSeries) As Boolean
 
         ' The series name reference formula must match exactly, and then the text of the first
-        ' cached point must match too.
+        ' cached point must match too. A series without a name matches only one without a name.
+        If work.SeriesText Is Nothing OrElse answer.SeriesText Is Nothing Then Return work.SeriesText Is Nothing AndAlso answer.SeriesText Is Nothing
+
         Dim workSeriesTextFormula As String = work.SeriesText.StringReference.Formula.InnerText
         Dim answerSeriesTextFormula As String = answer.SeriesText.StringReference.Formula.InnerText
 
@@ -171,18 +173,19 @@ Public Class Verifier4_5_4
         Dim workCategoryAxisData As C.CategoryAxisData = work.Elements(Of C.CategoryAxisData).FirstOrDefault
         Dim answerCategoryAxisData As C.CategoryAxisData = answer.Elements(Of C.CategoryAxisData).FirstOrDefault
 
-        Dim workStringRef As C.StringReference = workCategoryAxisData.StringReference
-        Dim answerStringRef As C.StringReference = answerCategoryAxisData.StringReference
+        Dim workStringRef As C.StringReference = workCategoryAxisData?.StringReference
+        Dim answerStringRef As C.StringReference = answerCategoryAxisData?.StringReference
 
         ' A category axis with no string reference on either side counts as a match.
         If workStringRef Is Nothing AndAlso answerStringRef Is Nothing Then
             Return True
         End If
+        If workStringRef Is Nothing OrElse answerStringRef Is Nothing Then Return False
 
-        Dim workSerieFormula As String = workStringRef.StrRefExtensionList.InnerText
-        Dim answerSerieFormula As String = answerStringRef.StrRefExtensionList.InnerText
+        Dim workSerieFormula As String = workStringRef.StrRefExtensionList?.InnerText
+        Dim answerSerieFormula As String = answerStringRef.StrRefExtensionList?.InnerText
 
-        If Not workSerieFormula.Equals(answerSerieFormula) Then
+        If Not String.Equals(workSerieFormula, answerSerieFormula) Then
             Return False
         End If
 

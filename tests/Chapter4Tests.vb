@@ -3,6 +3,8 @@ Imports DocumentFormat.OpenXml.Packaging
 Imports Xunit
 Imports Zalrovan.Mos.Excel2016
 Imports S = DocumentFormat.OpenXml.Spreadsheet
+Imports A = DocumentFormat.OpenXml.Drawing
+Imports Ch = DocumentFormat.OpenXml.Drawing.Charts
 
 Public Class Chapter4Tests
 
@@ -24,6 +26,14 @@ Public Class Chapter4Tests
 
     Private Shared Function FirstSheet(ByVal d As SpreadsheetDocument) As S.Worksheet
         Return d.WorkbookPart.WorksheetParts.First().Worksheet
+    End Function
+
+    ''' <summary>A copy of the book whose first chart has its n-th T (from 0) replaced by this element, or removed for Nothing.</summary>
+    Private Shared Function ChartWith(Of T As DocumentFormat.OpenXml.OpenXmlElement)(ByVal file As IO.FileInfo, ByVal n As Integer, ByVal element As DocumentFormat.OpenXml.OpenXmlElement) As IO.FileInfo
+        Return Edit(file, Sub(d)
+                              Dim old = d.WorkbookPart.WorksheetParts.First().DrawingsPart.ChartParts.First().ChartSpace.Descendants(Of T)().ElementAt(n)
+                              If element Is Nothing Then old.Remove() Else old.Parent.ReplaceChild(element, old)
+                          End Sub)
     End Function
 
     <Fact>
@@ -83,6 +93,8 @@ Public Class Chapter4Tests
                                                        End Sub)
         Assert.True(Check(Of Verifier4_1_5)(fitted(True), fitted(True)))
         Assert.False(Check(Of Verifier4_1_5)(fitted(False), fitted(True)))
+        ' A page setup without the fit flag.
+        Assert.False(Check(Of Verifier4_1_5)(EditSheet(fitted(True), Sub(p) p.Worksheet.SheetProperties.PageSetupProperties.FitToPage = Nothing), fitted(True)))
     End Sub
 
     ''' <summary>
@@ -190,6 +202,9 @@ Public Class Chapter4Tests
         Assert.True(Check(Of Verifier4_4_4)(Temperatures("accent2"), answer))
         Assert.False(Check(Of Verifier4_4_4)(Temperatures("accent1"), answer))
         Assert.False(Check(Of Verifier4_4_4)(Temperatures("accent2", "3"), answer))
+        ' A line in an RGB colour, a marker without fill.
+        Assert.False(Check(Of Verifier4_4_4)(ChartWith(Of A.SchemeColor)(answer, 0, New A.RgbColorModelHex() With {.Val = "FF0000"}), answer))
+        Assert.False(Check(Of Verifier4_4_4)(ChartWith(Of A.SolidFill)(answer, 1, New A.NoFill()), answer))
     End Sub
 
     ''' <summary>The book of tasks 4-5-1 to 4-5-3: formulas in F3:F22 and (percent) I3:I22.</summary>
@@ -258,6 +273,13 @@ Public Class Chapter4Tests
         Assert.True(Check(Of Verifier4_5_4)(Sales(), answer))
         Assert.False(Check(Of Verifier4_5_4)(Sales("clustered"), answer))
         Assert.False(Check(Of Verifier4_5_4)(Sales(anchors:=Frame & Frame), answer))
+        ' Without the fullRef extensions; another values range; categories by number, or none; no series name.
+        Dim plain = ChartWith(Of Ch.NumRefExtensionList)(ChartWith(Of Ch.StrRefExtensionList)(Sales(), 0, Nothing), 0, Nothing)
+        Assert.True(Check(Of Verifier4_5_4)(plain, plain))
+        Assert.False(Check(Of Verifier4_5_4)(ChartWith(Of Ch.Formula)(answer, 2, New Ch.Formula("最高売上分析!$C$4:$C$5")), answer))
+        Assert.False(Check(Of Verifier4_5_4)(ChartWith(Of Ch.StringReference)(answer, 1, New Ch.NumberReference(New Ch.Formula("最高売上分析!$A$4:$A$5"))), answer))
+        Assert.False(Check(Of Verifier4_5_4)(ChartWith(Of Ch.CategoryAxisData)(answer, 0, Nothing), answer))
+        Assert.False(Check(Of Verifier4_5_4)(ChartWith(Of Ch.SeriesText)(answer, 0, Nothing), answer))
     End Sub
 
     <Fact>
