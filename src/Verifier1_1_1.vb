@@ -33,7 +33,7 @@ Public Class Verifier1_1_1
     '************************************************************************************************************************************************************
     Protected Overrides Function VerifyInner() As Boolean
         Dim sheetIndex As Integer = WorkDocument.GetSheetIndex(TargetSheetName)
-        Dim answeSheetIndex As Integer = AnswerDocument.GetSheetIndex(TargetSheetName)
+        Dim answerSheetIndex As Integer = AnswerDocument.GetSheetIndex(TargetSheetName)
         If sheetIndex < 0 Then
             Return False
         End If
@@ -45,7 +45,7 @@ Public Class Verifier1_1_1
             Return False
         End If
 
-        Dim answerDefinedNameList As IEnumerable(Of DocumentFormat.OpenXml.Spreadsheet.DefinedName) = AnswerDocument.GetDefinedNames(answeSheetIndex)
+        Dim answerDefinedNameList As IEnumerable(Of DocumentFormat.OpenXml.Spreadsheet.DefinedName) = AnswerDocument.GetDefinedNames(answerSheetIndex)
 
         ' Answer names outside DefinedNames are skipped, so extra names in either workbook do
         ' not matter.
@@ -77,11 +77,11 @@ Public Class Verifier1_1_1
     ''' </summary>
     Private Function GetReference(ByVal definedNameValue As String) As String
 
-        Dim charAray() As String = definedNameValue.Split("!"c)
-        If charAray.Count = 1 Then
+        Dim parts() As String = definedNameValue.Split("!"c)
+        If parts.Count = 1 Then
             Return definedNameValue
         End If
-        Return charAray(1)
+        Return parts(1)
     End Function
 
 End Class

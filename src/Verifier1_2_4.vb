@@ -32,17 +32,17 @@ Public Class Verifier1_2_4
     '************************************************************************************************************************************************************
     Protected Overrides Function VerifyInner() As Boolean
         Dim sheetIndex As Integer = WorkDocument.GetSheetIndex(TargetSheetName)
-        Dim answeSheetIndex As Integer = AnswerDocument.GetSheetIndex(TargetSheetName)
+        Dim answerSheetIndex As Integer = AnswerDocument.GetSheetIndex(TargetSheetName)
 
         If sheetIndex < 0 Then Return False
 
         ' The loop variable holds a column letter, not a full cell address.
-        For Each cellAddress As String In checkColumnList
+        For Each columnLetter As String In checkColumnList
 
-            Dim isVisible As Boolean = WorkDocument.IsVisibleColumn(sheetIndex, cellAddress)
+            Dim isVisible As Boolean = WorkDocument.IsVisibleColumn(sheetIndex, columnLetter)
             ' Only the two results are compared, so the answer sheet decides whether each
             ' column must be hidden or shown.
-            Dim isAnswerVisible As Boolean = AnswerDocument.IsVisibleColumn(answeSheetIndex, cellAddress)
+            Dim isAnswerVisible As Boolean = AnswerDocument.IsVisibleColumn(answerSheetIndex, columnLetter)
 
             If Not isVisible = isAnswerVisible Then
                 Return False

@@ -110,8 +110,8 @@ Public Class Verifier1_3_3
         ' Columns are paired by position, not by name. The answer must have at least as many
         ' columns as the learner's table.
         For i As Integer = 0 To workColList.Count() - 1 Step 1
-            Dim workColFreeze As CalculatedColumnFormula = workColList(i).CalculatedColumnFormula
-            Dim answerColFreeze As CalculatedColumnFormula = answerColList(i).CalculatedColumnFormula
+            Dim workColFormula As CalculatedColumnFormula = workColList(i).CalculatedColumnFormula
+            Dim answerColFormula As CalculatedColumnFormula = answerColList(i).CalculatedColumnFormula
 
             ' A column without a formula in the answer must have none in the work either.
             If answerColList(i).CalculatedColumnFormula Is Nothing Then
@@ -126,7 +126,7 @@ Public Class Verifier1_3_3
                         Return False
                     End If
                 Else
-                    Dim workFormula As String = workColFreeze.InnerText
+                    Dim workFormula As String = workColFormula.InnerText
                     ' This is an exact text match. Any other spelling of the formula falls back to
                     ' the per-cell check rather than failing.
                     If Not ExpectedFormulaList.Contains(workFormula) Then

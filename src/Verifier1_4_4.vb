@@ -21,7 +21,7 @@ Public Class Verifier1_4_4
     ''' <summary>
     ''' 除外するグラフタイトル
     ''' </summary>
-    Private Const NontargetGraphName = "商品別売上数"
+    Private Const NontargetGraphTitle = "商品別売上数"
 
     ''' <summary>
     ''' 除外するグラフid
@@ -45,43 +45,43 @@ Public Class Verifier1_4_4
             Return False
         End If
 
-        ' Each loop keeps the last chart whose title differs from the excluded title. Despite
-        ' the name, IsSamePlotArea later requires this chart to contain an OfPieChart.
-        Dim workBarChart As New DocumentFormat.OpenXml.Drawing.Charts.Chart
-        Dim answerBarChart As New DocumentFormat.OpenXml.Drawing.Charts.Chart
+        ' Each loop keeps the last chart whose title differs from the excluded title.
+        ' IsSamePlotArea later requires this chart to contain an OfPieChart.
+        Dim workTargetChart As New DocumentFormat.OpenXml.Drawing.Charts.Chart
+        Dim answerTargetChart As New DocumentFormat.OpenXml.Drawing.Charts.Chart
 
         For Each workChart In workCharts
             ' 対象グラフの除外
-            If workChart.Title IsNot Nothing AndAlso workChart.Title.InnerText = NontargetGraphName Then
+            If workChart.Title IsNot Nothing AndAlso workChart.Title.InnerText = NontargetGraphTitle Then
                 Continue For
             End If
 
-            If workBarChart Is Nothing Then
+            If workTargetChart Is Nothing Then
                 Return False
             End If
 
-            workBarChart = workChart
+            workTargetChart = workChart
         Next
 
         For Each answerChart In answerCharts
             ' 対象グラフの除外
-            If answerChart.Title IsNot Nothing AndAlso answerChart.Title.InnerText = NontargetGraphName Then
+            If answerChart.Title IsNot Nothing AndAlso answerChart.Title.InnerText = NontargetGraphTitle Then
                 Continue For
             End If
 
-            If answerBarChart Is Nothing Then
+            If answerTargetChart Is Nothing Then
                 Return False
             End If
 
-            answerBarChart = answerChart
+            answerTargetChart = answerChart
         Next
 
         ' The anchor position is checked before the chart settings, and both must pass.
-        Dim sameToCellAncor = IsSameToCellAncor(workSheetIndex, answerSheetIndex)
-        If Not sameToCellAncor Then
+        Dim sameTwoCellAnchor = IsSameTwoCellAnchor(workSheetIndex, answerSheetIndex)
+        If Not sameTwoCellAnchor Then
             Return False
         End If
-        Dim sameChart = IsSameChart(workBarChart, answerBarChart)
+        Dim sameChart = IsSameChart(workTargetChart, answerTargetChart)
         If Not sameChart Then
             Return False
         End If
@@ -169,8 +169,8 @@ Public Class Verifier1_4_4
         Dim answerPieChart = answerOfPieChart
 
         ' データラベルの取得
-        Dim workDataLables = workPieChart.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.DataLabels).FirstOrDefault
-        Dim answerDataLables = answerPieChart.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.DataLabels).FirstOrDefault
+        Dim workDataLabels = workPieChart.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.DataLabels).FirstOrDefault
+        Dim answerDataLabels = answerPieChart.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.DataLabels).FirstOrDefault
 
         'GapWidth
         Dim workGapWidth = workPieChart.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.GapWidth).FirstOrDefault
@@ -196,8 +196,8 @@ Public Class Verifier1_4_4
             Return False
         End If
 
-        'DataLables
-        If Not IsSameDataLables(workDataLables, answerDataLables) Then
+        'DataLabels
+        If Not IsSameDataLabels(workDataLabels, answerDataLabels) Then
             Return False
         End If
 
@@ -226,9 +226,9 @@ Public Class Verifier1_4_4
     End Function
 
     ''' <summary>
-    ''' DataLables判定
+    ''' DataLabels判定
     ''' </summary>
-    Private Function IsSameDataLables(
+    Private Function IsSameDataLabels(
         work As DocumentFormat.OpenXml.Drawing.Charts.DataLabels,
         answer As DocumentFormat.OpenXml.Drawing.Charts.DataLabels) As Boolean
 
@@ -297,10 +297,10 @@ Public Class Verifier1_4_4
 
         ' 値の取得
         Dim workValues = work.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.Values).FirstOrDefault
-        Dim anserValues = answer.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.Values).FirstOrDefault
+        Dim answerValues = answer.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.Values).FirstOrDefault
 
         Dim workFormula = workValues.NumberReference.Formula.InnerText
-        Dim answerFormula = anserValues.NumberReference.Formula.InnerText
+        Dim answerFormula = answerValues.NumberReference.Formula.InnerText
 
         If Not workFormula.Equals(answerFormula) Then
             Return False
@@ -359,24 +359,24 @@ Public Class Verifier1_4_4
         Dim workCategoryAxisData = work.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.CategoryAxisData).FirstOrDefault
         Dim answerCategoryAxisData = answer.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.CategoryAxisData).FirstOrDefault
 
-        Dim workSrtRef = workCategoryAxisData.StringReference
-        Dim answerSrtRef = answerCategoryAxisData.StringReference
+        Dim workStrRef = workCategoryAxisData.StringReference
+        Dim answerStrRef = answerCategoryAxisData.StringReference
 
 
-        Dim workFormula = workSrtRef.Formula.InnerText
-        Dim answerFormula = answerSrtRef.Formula.InnerText
+        Dim workFormula = workStrRef.Formula.InnerText
+        Dim answerFormula = answerStrRef.Formula.InnerText
         If Not workFormula.Equals(answerFormula) Then
             Return False
         End If
 
 
         'pointの数
-        If Not workSrtRef.StringCache.PointCount.Val.Value = answerSrtRef.StringCache.PointCount.Val.Value Then
+        If Not workStrRef.StringCache.PointCount.Val.Value = answerStrRef.StringCache.PointCount.Val.Value Then
             Return False
         End If
 
-        Dim workStringPoints = workSrtRef.StringCache.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.StringPoint).ToList
-        Dim answerStringPoints = answerSrtRef.StringCache.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.StringPoint).ToList
+        Dim workStringPoints = workStrRef.StringCache.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.StringPoint).ToList
+        Dim answerStringPoints = answerStrRef.StringCache.Elements(Of DocumentFormat.OpenXml.Drawing.Charts.StringPoint).ToList
         If Not workStringPoints.Count = answerStringPoints.Count Then
             Return False
         End If
@@ -398,24 +398,24 @@ Public Class Verifier1_4_4
     ''' Only the work anchors are checked for position. The answer anchors are used only for
     ''' their count.
     ''' </summary>
-    Private Function IsSameToCellAncor(workSheetIndex As Integer, answerSheetIndex As Integer) As Boolean
+    Private Function IsSameTwoCellAnchor(workSheetIndex As Integer, answerSheetIndex As Integer) As Boolean
 
 
-        Dim workTwoCellAncors = WorkDocument.GetTwoCellAncor(workSheetIndex, False)
-        Dim answerTwoCellAncors = AnswerDocument.GetTwoCellAncor(answerSheetIndex, False)
+        Dim workTwoCellAnchors = WorkDocument.GetTwoCellAncor(workSheetIndex, False)
+        Dim answerTwoCellAnchors = AnswerDocument.GetTwoCellAncor(answerSheetIndex, False)
 
         ' A drawing that differs only in its number of anchors fails here, before any position
         ' is read.
-        If Not workTwoCellAncors.Count.ToString.Equals(answerTwoCellAncors.Count.ToString) Then
+        If Not workTwoCellAnchors.Count.ToString.Equals(answerTwoCellAnchors.Count.ToString) Then
             Return False
         End If
 
-        Dim workTargetCellAncor As New DocumentFormat.OpenXml.Drawing.Spreadsheet.TwoCellAnchor
+        Dim workTargetCellAnchor As New DocumentFormat.OpenXml.Drawing.Spreadsheet.TwoCellAnchor
 
-        For Each workCellAncor In workTwoCellAncors
+        For Each workCellAnchor In workTwoCellAnchors
 
             ' 子要素の GraphicFrame を取得
-            Dim graphicFrame = workCellAncor.Elements(Of DocumentFormat.OpenXml.Drawing.Spreadsheet.GraphicFrame).FirstOrDefault()
+            Dim graphicFrame = workCellAnchor.Elements(Of DocumentFormat.OpenXml.Drawing.Spreadsheet.GraphicFrame).FirstOrDefault()
 
             ' NonVisualDrawingProperties を取得
             Dim nonVisualDrawingProperties = graphicFrame.NonVisualGraphicFrameProperties.NonVisualDrawingProperties
@@ -430,16 +430,16 @@ Public Class Verifier1_4_4
 
                 ' When several anchors qualify, the last one in document order is the one
                 ' whose cells are checked.
-                workTargetCellAncor = workCellAncor
+                workTargetCellAnchor = workCellAnchor
             End If
         Next
 
-        If workTargetCellAncor Is Nothing Then
+        If workTargetCellAnchor Is Nothing Then
             Return False
         End If
 
         ' The target anchor is checked against rows 2 and 13 and columns G and M.
-        If Not IsSameCellAddress(workTargetCellAncor, 2, "G", 13, "M") Then
+        If Not IsSameCellAddress(workTargetCellAnchor, 2, "G", 13, "M") Then
             Return False
         End If
 

@@ -39,16 +39,16 @@ Public Class Verifier1_5_7
     ''' <returns>判定結果</returns>
     Private Function IsSameAlternateTextForGraph(workSheetIndex As Integer, answerSheetIndex As Integer) As Boolean
         'MOS 2013ファイルの場合も相対のパスを用いてGraphicFrameを指定しているため相対パスを用いる
-        Dim wTwoCellAncor As IEnumerable(Of TwoCellAnchor) = WorkDocument.GetTwoCellAncor(workSheetIndex)
-        Dim aTwoCellAncor As IEnumerable(Of TwoCellAnchor) = AnswerDocument.GetTwoCellAncor(answerSheetIndex)
+        Dim workTwoCellAnchors As IEnumerable(Of TwoCellAnchor) = WorkDocument.GetTwoCellAncor(workSheetIndex)
+        Dim answerTwoCellAnchors As IEnumerable(Of TwoCellAnchor) = AnswerDocument.GetTwoCellAncor(answerSheetIndex)
         'Twoアンカー要素の個数が一致しない場合
-        If wTwoCellAncor Is Nothing OrElse wTwoCellAncor.Count <> aTwoCellAncor.Count Then
+        If workTwoCellAnchors Is Nothing OrElse workTwoCellAnchors.Count <> answerTwoCellAnchors.Count Then
             Return False
         End If
         ' Only the first anchor on each sheet is compared, so the chart must be the first
         ' anchored object.
-        Dim workTwoCellAnchor As TwoCellAnchor = wTwoCellAncor.FirstOrDefault()
-        Dim answerTwoCellAnchor As TwoCellAnchor = aTwoCellAncor.FirstOrDefault()
+        Dim workTwoCellAnchor As TwoCellAnchor = workTwoCellAnchors.FirstOrDefault()
+        Dim answerTwoCellAnchor As TwoCellAnchor = answerTwoCellAnchors.FirstOrDefault()
 
         'GraphicFrameを指定
         Dim workGraphicFrame As GraphicFrame = workTwoCellAnchor.Elements(Of GraphicFrame)().FirstOrDefault()
@@ -83,23 +83,23 @@ Public Class Verifier1_5_7
         End If
 
         '「title」要素かつ内容が解答データと一致している場合
-        Dim wtitle As OpenXmlAttribute = workNonVisualGraphicFrameProperties.NonVisualDrawingProperties.GetAttributes().FirstOrDefault(Function(a) a.LocalName.Equals("title"))
-        Dim atitle As OpenXmlAttribute = ansNonVisualGraphicFrameProperties.NonVisualDrawingProperties.GetAttributes().FirstOrDefault(Function(a) a.LocalName.Equals("title"))
-        Dim wdesc As OpenXmlAttribute = workNonVisualGraphicFrameProperties.NonVisualDrawingProperties.GetAttributes().FirstOrDefault(Function(a) a.LocalName.Equals("descr"))
-        Dim adesc As OpenXmlAttribute = ansNonVisualGraphicFrameProperties.NonVisualDrawingProperties.GetAttributes().FirstOrDefault(Function(a) a.LocalName.Equals("descr"))
+        Dim workTitle As OpenXmlAttribute = workNonVisualGraphicFrameProperties.NonVisualDrawingProperties.GetAttributes().FirstOrDefault(Function(a) a.LocalName.Equals("title"))
+        Dim answerTitle As OpenXmlAttribute = ansNonVisualGraphicFrameProperties.NonVisualDrawingProperties.GetAttributes().FirstOrDefault(Function(a) a.LocalName.Equals("title"))
+        Dim workDesc As OpenXmlAttribute = workNonVisualGraphicFrameProperties.NonVisualDrawingProperties.GetAttributes().FirstOrDefault(Function(a) a.LocalName.Equals("descr"))
+        Dim answerDesc As OpenXmlAttribute = ansNonVisualGraphicFrameProperties.NonVisualDrawingProperties.GetAttributes().FirstOrDefault(Function(a) a.LocalName.Equals("descr"))
 
         ' A chart that has neither title nor descr set fails this check.
-        If wtitle.Value Is Nothing AndAlso wdesc.Value Is Nothing Then
+        If workTitle.Value Is Nothing AndAlso workDesc.Value Is Nothing Then
             Return False
         End If
 
-        If Not IsExistEither(wtitle.LocalName, atitle.LocalName) Then
-            If Not wtitle.Value.Equals(atitle.Value) Then
+        If Not IsExistEither(workTitle.LocalName, answerTitle.LocalName) Then
+            If Not workTitle.Value.Equals(answerTitle.Value) Then
                 Return False
             End If
-        ElseIf Not IsExistEither(wdesc.LocalName, atitle.LocalName) Then
+        ElseIf Not IsExistEither(workDesc.LocalName, answerTitle.LocalName) Then
             ' The description matches the answer's description, or its title when it has none.
-            If Not wdesc.Value.Equals(If(adesc.Value, atitle.Value)) Then
+            If Not workDesc.Value.Equals(If(answerDesc.Value, answerTitle.Value)) Then
                 Return False
             End If
         Else

@@ -141,10 +141,10 @@ Public Class Verifier1_7_4
             Return False
         End If
 
-        Dim windair = workTableColumnsList.ElementAtOrDefault(TargetPercentColumn)
-        Dim answerdair = answerTableColumnsList.ElementAtOrDefault(TargetPercentColumn)
+        Dim workPercentColumn = workTableColumnsList.ElementAtOrDefault(TargetPercentColumn)
+        Dim answerPercentColumn = answerTableColumnsList.ElementAtOrDefault(TargetPercentColumn)
 
-        If windair Is Nothing Then
+        If workPercentColumn Is Nothing Then
             Return False
         End If
 
@@ -154,23 +154,23 @@ Public Class Verifier1_7_4
         ' If the column has no data cell style, or a different one from the answer's, the
         ' percent format must come from the differential format at index DataFormatId. Only
         ' its first NumberingFormat is compared.
-        If windair.DataCellStyle Is Nothing OrElse Not windair.DataCellStyle.Value.Equals(answerdair.DataCellStyle?.Value) Then
+        If workPercentColumn.DataCellStyle Is Nothing OrElse Not workPercentColumn.DataCellStyle.Value.Equals(answerPercentColumn.DataCellStyle?.Value) Then
 
-            If windair.DataFormatId Is Nothing Then
+            If workPercentColumn.DataFormatId Is Nothing Then
                 Return False
             End If
-            Dim dxf = workStylesheet.DifferentialFormats.Elements(Of DifferentialFormat)().ElementAtOrDefault(CInt(CUInt(windair.DataFormatId)))
+            Dim dxf = workStylesheet.DifferentialFormats.Elements(Of DifferentialFormat)().ElementAtOrDefault(CInt(CUInt(workPercentColumn.DataFormatId)))
             Dim nf = dxf.Elements(Of NumberingFormat).FirstOrDefault
 
             If nf Is Nothing OrElse Not ExpectedPercentFormats.Contains(nf.FormatCode.Value) Then
                 Return False
             End If
 
-        ElseIf Not windair.DataFormatId Is Nothing Then
+        ElseIf Not workPercentColumn.DataFormatId Is Nothing Then
 
             ' When the named style matches the answer's, an attached differential format is
             ' still required to hold an accepted percent format.
-            Dim dxf = workStylesheet.DifferentialFormats.Elements(Of DifferentialFormat)().ElementAtOrDefault(CInt(CUInt(windair.DataFormatId)))
+            Dim dxf = workStylesheet.DifferentialFormats.Elements(Of DifferentialFormat)().ElementAtOrDefault(CInt(CUInt(workPercentColumn.DataFormatId)))
             Dim nf = dxf.Elements(Of NumberingFormat).FirstOrDefault
 
             If nf Is Nothing OrElse Not ExpectedPercentFormats.Contains(nf.FormatCode.Value) Then
