@@ -51,9 +51,9 @@ Public Class Verifier2_2_1
                                                                                                         Return s.Descendants(Of GradientFill).Count <> 0
                                                                                                     End Function)
         '解答Sheet
-        Dim anserShapes As List(Of DocumentFormat.OpenXml.Drawing.Spreadsheet.Shape) = MyBase.AnswerDocument.GetShapes(answerSheetIndex)
+        Dim answerShapes As List(Of DocumentFormat.OpenXml.Drawing.Spreadsheet.Shape) = MyBase.AnswerDocument.GetShapes(answerSheetIndex)
 
-        Dim anserShape As DocumentFormat.OpenXml.Drawing.Spreadsheet.Shape = anserShapes.FirstOrDefault(Function(s As DocumentFormat.OpenXml.Drawing.Spreadsheet.Shape) As Boolean
+        Dim answerShape As DocumentFormat.OpenXml.Drawing.Spreadsheet.Shape = answerShapes.FirstOrDefault(Function(s As DocumentFormat.OpenXml.Drawing.Spreadsheet.Shape) As Boolean
                                                                                                             Return s.Descendants(Of GradientFill).Count <> 0
                                                                                                         End Function)
 
@@ -62,22 +62,22 @@ Public Class Verifier2_2_1
         End If
         ' The text box must keep the same name as in the model answer.
         If Not MyBase.IsSameVal_OpenXmlSimpleType(Of DocumentFormat.OpenXml.StringValue) _
-            (targetShape.NonVisualShapeProperties.NonVisualDrawingProperties.Name, anserShape.NonVisualShapeProperties.NonVisualDrawingProperties.Name, Nothing) Then
+            (targetShape.NonVisualShapeProperties.NonVisualDrawingProperties.Name, answerShape.NonVisualShapeProperties.NonVisualDrawingProperties.Name, Nothing) Then
             Return False
         End If
 
         If Not MyBase.IsSameVal_OpenXmlSimpleType(Of DocumentFormat.OpenXml.BooleanValue) _
-           (targetShape.NonVisualShapeProperties.NonVisualShapeDrawingProperties.TextBox, anserShape.NonVisualShapeProperties.NonVisualShapeDrawingProperties.TextBox, Nothing) Then
+           (targetShape.NonVisualShapeProperties.NonVisualShapeDrawingProperties.TextBox, answerShape.NonVisualShapeProperties.NonVisualShapeDrawingProperties.TextBox, Nothing) Then
             Return False
         End If
 
         ' The full text of the box must equal the model answer's text exactly, including any
         ' paragraph text, before formatting is looked at.
-        If Not targetShape.TextBody.InnerText.Equals(anserShape.TextBody.InnerText) Then
+        If Not targetShape.TextBody.InnerText.Equals(answerShape.TextBody.InnerText) Then
             Return False
         End If
         Dim targetRun As Run = targetShape.TextBody.GetFirstChild(Of Paragraph).GetFirstChild(Of Run)
-        Dim answerRun As Run = anserShape.TextBody.GetFirstChild(Of Paragraph).GetFirstChild(Of Run)
+        Dim answerRun As Run = answerShape.TextBody.GetFirstChild(Of Paragraph).GetFirstChild(Of Run)
         ' Only the first run of the first paragraph is checked. Any explicit solid text fill on it
         ' fails the check, whatever its color.
         Dim targetSolidFill As SolidFill = targetRun.RunProperties.GetFirstChild(Of SolidFill)
@@ -88,29 +88,29 @@ Public Class Verifier2_2_1
         ' Only a gradient directly under the shape properties counts as the shape fill. A gradient
         ' found elsewhere in the shape, which can satisfy the search for targetShape, does not
         ' pass here.
-        Dim targetGradiendFill As GradientFill = targetShape.ShapeProperties.Elements(Of GradientFill).FirstOrDefault
-        Dim answerGradiendFill As GradientFill = anserShape.ShapeProperties.Elements(Of GradientFill).FirstOrDefault
-        If targetGradiendFill Is Nothing Then
+        Dim targetGradientFill As GradientFill = targetShape.ShapeProperties.Elements(Of GradientFill).FirstOrDefault
+        Dim answerGradientFill As GradientFill = answerShape.ShapeProperties.Elements(Of GradientFill).FirstOrDefault
+        If targetGradientFill Is Nothing Then
             Return False
         End If
 
-        If Not IsSameGradiendFill(targetGradiendFill, answerGradiendFill) Then
+        If Not IsSameGradientFill(targetGradientFill, answerGradientFill) Then
             Return False
         End If
 
         Return True
     End Function
-    Private Function IsSameGradiendFill(arg0 As GradientFill, arg1 As GradientFill) As Boolean
-        If arg0 Is Nothing AndAlso arg1 Is Nothing Then
+    Private Function IsSameGradientFill(targetFill As GradientFill, answerFill As GradientFill) As Boolean
+        If targetFill Is Nothing AndAlso answerFill Is Nothing Then
             Return True
         End If
 
-        If arg0 Is Nothing OrElse arg1 Is Nothing Then
+        If targetFill Is Nothing OrElse answerFill Is Nothing Then
             Return False
         End If
 
-        Dim targetStopList As IEnumerable(Of GradientStop) = arg0.Descendants(Of GradientStop)
-        Dim answerStopList As IEnumerable(Of GradientStop) = arg1.Descendants(Of GradientStop)
+        Dim targetStopList As IEnumerable(Of GradientStop) = targetFill.Descendants(Of GradientStop)
+        Dim answerStopList As IEnumerable(Of GradientStop) = answerFill.Descendants(Of GradientStop)
 
         ' Every stop in the model answer needs at least one learner stop with the same position,
         ' scheme color, luminance modulation, luminance offset and alpha. Extra learner stops are
@@ -150,19 +150,19 @@ Public Class Verifier2_2_1
 
         ' If neither side has a linear gradient, the fills count as equal without further checks.
         ' Only the angle and the scaled flag of a linear gradient are compared.
-        Dim targetLinerGradiendFill As LinearGradientFill = arg0.Descendants(Of LinearGradientFill).FirstOrDefault
-        Dim answerLinerGradiendFill As LinearGradientFill = arg1.Descendants(Of LinearGradientFill).FirstOrDefault
-        If targetLinerGradiendFill Is Nothing AndAlso answerLinerGradiendFill Is Nothing Then
+        Dim targetLinearGradientFill As LinearGradientFill = targetFill.Descendants(Of LinearGradientFill).FirstOrDefault
+        Dim answerLinearGradientFill As LinearGradientFill = answerFill.Descendants(Of LinearGradientFill).FirstOrDefault
+        If targetLinearGradientFill Is Nothing AndAlso answerLinearGradientFill Is Nothing Then
             Return True
         End If
-        If targetLinerGradiendFill Is Nothing OrElse answerLinerGradiendFill Is Nothing Then
+        If targetLinearGradientFill Is Nothing OrElse answerLinearGradientFill Is Nothing Then
             Return False
         End If
         ' Angles are in 60000ths of a degree, so a 90 degree gradient is stored as 5400000.
-        If Not Me.IsSameVal(targetLinerGradiendFill.Angle, answerLinerGradiendFill.Angle) Then
+        If Not Me.IsSameVal(targetLinearGradientFill.Angle, answerLinearGradientFill.Angle) Then
             Return False
         End If
-        If Not Me.IsSameVal(targetLinerGradiendFill.Scaled, answerLinerGradiendFill.Scaled) Then
+        If Not Me.IsSameVal(targetLinearGradientFill.Scaled, answerLinearGradientFill.Scaled) Then
             Return False
         End If
 
@@ -307,13 +307,13 @@ Public Class Verifier2_2_2
         '計算対象は5～12行目まで。
         '5～12行目まで順にチェック
         For rowIndex As Integer = 5 To 12
-            Dim answer As Boolean = MyBase.IsSameCellStyle(workSheetIndex, rowIndex, SpreadsheetDocument.GetColumnNumberFromLetter("B"), answerSheetIndex)
-            If Not answer Then
+            Dim isSame As Boolean = MyBase.IsSameCellStyle(workSheetIndex, rowIndex, SpreadsheetDocument.GetColumnNumberFromLetter("B"), answerSheetIndex)
+            If Not isSame Then
                 Return False
             End If
-            answer = MyBase.IsSameCellAlignment(workSheetIndex, rowIndex, SpreadsheetDocument.GetColumnNumberFromLetter("B"), answerSheetIndex)
+            isSame = MyBase.IsSameCellAlignment(workSheetIndex, rowIndex, SpreadsheetDocument.GetColumnNumberFromLetter("B"), answerSheetIndex)
 
-            If Not answer Then
+            If Not isSame Then
                 Return False
             End If
         Next
@@ -327,18 +327,18 @@ Public Class Verifier2_2_2
         '各計算対象にて初めてNGとなったものに対して
         '失敗したケースを判断するための処理
         '6行目
-        Dim answer As Boolean = MyBase.IsSameCellStyle(workSheetIndex, 6, SpreadsheetDocument.GetColumnNumberFromLetter("A"), answerSheetIndex)
+        Dim isSame As Boolean = MyBase.IsSameCellStyle(workSheetIndex, 6, SpreadsheetDocument.GetColumnNumberFromLetter("A"), answerSheetIndex)
         ' A6 and C6 are examined only in this path. Either one differing from the model answer
         ' returns False.
-        If Not answer Then
+        If Not isSame Then
             Return False
         End If
         If Not MyBase.IsSameCellAlignment(workSheetIndex, 6, SpreadsheetDocument.GetColumnNumberFromLetter("A"), answerSheetIndex) Then
             Return False
         End If
 
-        answer = MyBase.IsSameCellStyle(workSheetIndex, 6, SpreadsheetDocument.GetColumnNumberFromLetter("C"), answerSheetIndex)
-        If Not answer Then
+        isSame = MyBase.IsSameCellStyle(workSheetIndex, 6, SpreadsheetDocument.GetColumnNumberFromLetter("C"), answerSheetIndex)
+        If Not isSame Then
             Return False
         End If
         If Not MyBase.IsSameCellAlignment(workSheetIndex, 6, SpreadsheetDocument.GetColumnNumberFromLetter("C"), answerSheetIndex) Then
@@ -390,11 +390,11 @@ Public Class Verifier2_2_3
             Return False
         End If
         '指定した書式を設定してあるか
-        For Each colueLetter As String In Me.TargetColumnLetterList
-            If Not MyBase.IsSameCellStyle(workSheetIndex, 13, SpreadsheetDocument.GetColumnNumberFromLetter(colueLetter), answerSheetIndex) Then
+        For Each columnLetter As String In Me.TargetColumnLetterList
+            If Not MyBase.IsSameCellStyle(workSheetIndex, 13, SpreadsheetDocument.GetColumnNumberFromLetter(columnLetter), answerSheetIndex) Then
                 Return False
             End If
-            If Not MyBase.IsSameCellAlignment(workSheetIndex, 13, SpreadsheetDocument.GetColumnNumberFromLetter(colueLetter), answerSheetIndex) Then
+            If Not MyBase.IsSameCellAlignment(workSheetIndex, 13, SpreadsheetDocument.GetColumnNumberFromLetter(columnLetter), answerSheetIndex) Then
                 Return False
             End If
         Next

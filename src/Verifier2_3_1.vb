@@ -23,8 +23,8 @@ Public Class Verifier2_3_1
         Dim workTables As List(Of Table) = WorkDocument.GetTables(sheetIndex)
         ' String.Equals is an exact ordinal match, so the reference must be written exactly as
         ' the constant.
-        Dim answerTable As Table = workTables.FirstOrDefault(Function(t) t.Reference.Value.Equals(AnswerTargetAddress))
-        If answerTable IsNot Nothing Then
+        Dim workTable As Table = workTables.FirstOrDefault(Function(t) t.Reference.Value.Equals(AnswerTargetAddress))
+        If workTable IsNot Nothing Then
             ' A table at I3:J8 fails the check, because the answer must not have one.
             Return False
         End If

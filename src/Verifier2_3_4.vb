@@ -41,8 +41,8 @@ Public Class Verifier2_3_4
            Return False
        End If
 
-       Dim wstinfo As TableStyleInfo = workTable.TableStyleInfo
-       Dim atinfo As TableStyleInfo = answerTable.TableStyleInfo
+       Dim workStyleInfo As TableStyleInfo = workTable.TableStyleInfo
+       Dim answerStyleInfo As TableStyleInfo = answerTable.TableStyleInfo
 
 
        '２．解答と作成ファイルとを比較する

@@ -40,22 +40,22 @@ Public Class Verifier2_4_1
 
         ' 系列の比較
         For i As Integer = 0 To workSeries.Count - 1
-            Dim ws As RadarChartSeries = workSeries(i)
-            Dim [as] As RadarChartSeries = answerSeries(i)
+            Dim workSer As RadarChartSeries = workSeries(i)
+            Dim answerSer As RadarChartSeries = answerSeries(i)
             ' 系列名の比較
-            If ws.SeriesText Is Nothing OrElse ws.SeriesText.StringReference Is Nothing Then
+            If workSer.SeriesText Is Nothing OrElse workSer.SeriesText.StringReference Is Nothing Then
                 Return False
             End If
-            If ws.SeriesText.StringReference.Formula.InnerText <> [as].SeriesText.StringReference.Formula.InnerText Then
+            If workSer.SeriesText.StringReference.Formula.InnerText <> answerSer.SeriesText.StringReference.Formula.InnerText Then
                 Return False
             End If
             ' カテゴリデータの比較
-            If (CType(ws.Elements(Of CategoryAxisData).FirstOrDefault(), AxisDataSourceType)).StringReference.Formula.InnerText <> (CType([as].Elements(Of CategoryAxisData).FirstOrDefault(), AxisDataSourceType)).StringReference.Formula.InnerText Then
+            If workSer.Elements(Of CategoryAxisData).FirstOrDefault().StringReference.Formula.InnerText <> answerSer.Elements(Of CategoryAxisData).FirstOrDefault().StringReference.Formula.InnerText Then
                 Return False
             End If
 
             ' The value range is compared the same way.
-            If (CType(ws.Elements(Of Values).FirstOrDefault(), NumberDataSourceType)).NumberReference.Formula.InnerText <> (CType([as].Elements(Of Values).FirstOrDefault(), NumberDataSourceType)).NumberReference.Formula.InnerText Then
+            If workSer.Elements(Of Values).FirstOrDefault().NumberReference.Formula.InnerText <> answerSer.Elements(Of Values).FirstOrDefault().NumberReference.Formula.InnerText Then
                 Return False
             End If
 

@@ -82,16 +82,16 @@ Public Class Verifier2_4_2
             Return String.Empty
         End If
 
-        Dim charTitleList As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Run)
+        Dim chartTitleList As IEnumerable(Of DocumentFormat.OpenXml.Drawing.Run)
         ' Collects runs from every paragraph in document order, so runs "A" and "B" give "AB".
-        charTitleList = chart.Title.ChartText.Descendants(Of DocumentFormat.OpenXml.Drawing.Run)()
+        chartTitleList = chart.Title.ChartText.Descendants(Of DocumentFormat.OpenXml.Drawing.Run)()
 
-        If charTitleList.Count <= 0 Then
+        If chartTitleList.Count <= 0 Then
             Return String.Empty
         End If
 
         Dim chartTitle As New System.Text.StringBuilder()
-        For Each t As DocumentFormat.OpenXml.Drawing.Run In charTitleList
+        For Each t As DocumentFormat.OpenXml.Drawing.Run In chartTitleList
             ' A run without a text element adds nothing to the title.
             If t.Text Is Nothing Then
                 Continue For

@@ -48,9 +48,9 @@ Public Class Verifier2_4_3
     ''' <returns></returns>
     Private Function isSameSerColor(ByVal workSer As RadarChartSeries, ByVal answerSer As RadarChartSeries) As Boolean
         ' 系列の線
-        Dim workSerOutline As Outline = CType(workSer.ChartShapeProperties, ChartShapeProperties).Elements(Of Outline).FirstOrDefault
+        Dim workSerOutline As Outline = workSer.ChartShapeProperties.Elements(Of Outline).FirstOrDefault
         ' The line colour comes from the first outline in the series' own shape properties.
-        Dim answerSerOutline As Outline = CType(answerSer.ChartShapeProperties, ChartShapeProperties).Elements(Of Outline).FirstOrDefault
+        Dim answerSerOutline As Outline = answerSer.ChartShapeProperties.Elements(Of Outline).FirstOrDefault
         ' 線の色を比較する。
         Dim workSerColor As SolidFill = workSerOutline.Elements(Of SolidFill).FirstOrDefault
         Dim answerSerColor As SolidFill = answerSerOutline.Elements(Of SolidFill).FirstOrDefault
@@ -60,15 +60,15 @@ Public Class Verifier2_4_3
         End If
         ' マーカー比較
         ' マーカーの塗りつぶし色を比較する
-        Dim workMarkerColor As SolidFill = CType(workSer.Elements(Of Marker).FirstOrDefault().ChartShapeProperties, ChartShapeProperties).Elements(Of SolidFill).FirstOrDefault
-        Dim answerMarkerColor As SolidFill = CType(answerSer.Elements(Of Marker).FirstOrDefault().ChartShapeProperties, ChartShapeProperties).Elements(Of SolidFill).FirstOrDefault
+        Dim workMarkerColor As SolidFill = workSer.Elements(Of Marker).FirstOrDefault().ChartShapeProperties.Elements(Of SolidFill).FirstOrDefault
+        Dim answerMarkerColor As SolidFill = answerSer.Elements(Of Marker).FirstOrDefault().ChartShapeProperties.Elements(Of SolidFill).FirstOrDefault
         If IsSameVal_OpenXmlSimpleType(workMarkerColor.SchemeColor.Val, answerMarkerColor.SchemeColor.Val, Nothing) = False Then
             Return False
         End If
 
         ' マーカーの枠線の色を比較する
-        Dim workMarkerOutline As Outline = CType(workSer.Elements(Of Marker).FirstOrDefault().ChartShapeProperties, ChartShapeProperties).Elements(Of Outline).FirstOrDefault
-        Dim answerMarkerOutline As Outline = CType(answerSer.Elements(Of Marker).FirstOrDefault().ChartShapeProperties, ChartShapeProperties).Elements(Of Outline).FirstOrDefault
+        Dim workMarkerOutline As Outline = workSer.Elements(Of Marker).FirstOrDefault().ChartShapeProperties.Elements(Of Outline).FirstOrDefault
+        Dim answerMarkerOutline As Outline = answerSer.Elements(Of Marker).FirstOrDefault().ChartShapeProperties.Elements(Of Outline).FirstOrDefault
         Dim workMarkerBorder As SolidFill = workMarkerOutline.Elements(Of SolidFill).FirstOrDefault
         Dim answerMarkerBorder As SolidFill = answerMarkerOutline.Elements(Of SolidFill).FirstOrDefault
         If IsSameVal_OpenXmlSimpleType(workMarkerBorder.SchemeColor.Val, answerMarkerBorder.SchemeColor.Val, Nothing) = False Then

@@ -8,10 +8,10 @@ Public Class Verifier2_5_1
 
 	Protected Overrides Function VerifyInner() As Boolean
 		' Only the colour scheme name is compared, not the individual colours.
-		Dim workPart = WorkDocument.GetWorkBookTheme().ThemeElements.ColorScheme
-		Dim answerPart = AnswerDocument.GetWorkBookTheme().ThemeElements.ColorScheme
+		Dim workColorScheme = WorkDocument.GetWorkBookTheme().ThemeElements.ColorScheme
+		Dim answerColorScheme = AnswerDocument.GetWorkBookTheme().ThemeElements.ColorScheme
 
-		If Not IsSameVal_OpenXmlSimpleType(workPart.Name, answerPart.Name) Then Return False
+		If Not IsSameVal_OpenXmlSimpleType(workColorScheme.Name, answerColorScheme.Name) Then Return False
 
 		Return True
 	End Function
@@ -20,10 +20,10 @@ Public Class Verifier2_5_1
 	''' The mistake check compares the theme's own name instead of its colour scheme name.
 	''' </summary>
 	Protected Overrides Function VerifyInnerMistake() As Boolean
-		Dim workPart = WorkDocument.GetWorkBookTheme()
-		Dim answerPart = AnswerDocument.GetWorkBookTheme()
+		Dim workTheme = WorkDocument.GetWorkBookTheme()
+		Dim answerTheme = AnswerDocument.GetWorkBookTheme()
 
-		If Not IsSameVal_OpenXmlSimpleType(workPart.Name, answerPart.Name) Then Return False
+		If Not IsSameVal_OpenXmlSimpleType(workTheme.Name, answerTheme.Name) Then Return False
 
 		Return True
 	End Function
