@@ -43,12 +43,12 @@ Public Class Verifier3_1_5
 
         ' Lookup is by exact file name. If no sub document matches, the empty pair gives
         ' Nothing and the check fails.
-        Dim targetSheet As Mos2016.Core.SpreadsheetDocument =
-            CType(MyBase.WorkSubDocuments.FirstOrDefault(Function(s) "2017年エントリー_bp.xlsx".Equals(s.Key.Name)).Value, Mos2016.Core.SpreadsheetDocument)
-        If targetSheet Is Nothing Then Return False
+        Dim sourceWorkbook As Mos2016.Core.SpreadsheetDocument =
+            MyBase.WorkSubDocuments.FirstOrDefault(Function(s) "2017年エントリー_bp.xlsx".Equals(s.Key.Name)).Value
+        If sourceWorkbook Is Nothing Then Return False
 
         'とりあえずシートの存在のみチェック
-        If targetSheet.GetSheetNames.Contains(TargetSheetName) = False Then Return False
+        If sourceWorkbook.GetSheetNames.Contains(TargetSheetName) = False Then Return False
 
         Return True
 

@@ -10,7 +10,7 @@ Public Class Verifier3_2_4
     ''' <summary>
     ''' A sort may be recorded over either range. A4:I91 is tried first, then A4:I88.
     ''' </summary>
-    Private Const TargetAreaForProfessinal As String = "A4:I88"
+    Private Const TargetAreaForProfessional As String = "A4:I88"
 
     ''' <summary>
     ''' Checks outline levels of rows 3 to 93, the subtotal and total rows, a single ascending
@@ -91,7 +91,7 @@ Public Class Verifier3_2_4
         ' When no sort state exists on A4:I91, A4:I88 is tried. If neither exists, the check
         ' fails.
         If sortState Is Nothing Then
-            sortState = MyBase.WorkDocument.GetSortState(index, TargetAreaForProfessinal)
+            sortState = MyBase.WorkDocument.GetSortState(index, TargetAreaForProfessional)
             If sortState Is Nothing Then Return False
         End If
         Dim sortConditions As IEnumerable(Of DocumentFormat.OpenXml.Spreadsheet.SortCondition) = sortState.Elements(Of DocumentFormat.OpenXml.Spreadsheet.SortCondition)()

@@ -33,20 +33,20 @@ Public Class Verifier3_2_5
         If MyBase.IsSameVal_OpenXmlSimpleType(Of DocumentFormat.OpenXml.BooleanValue)(
                 workSheetProperties.PageSetupProperties?.FitToPage, answerSheetProperties.PageSetupProperties?.FitToPage, Nothing) = False Then Return False
 
-        Dim workTargetSheet As DocumentFormat.OpenXml.Spreadsheet.PageSetup = MyBase.WorkDocument.GetPageSetup(index)
-        Dim answerTargetSheet As DocumentFormat.OpenXml.Spreadsheet.PageSetup = MyBase.AnswerDocument.GetPageSetup(answerIndex)
+        Dim workPageSetup As DocumentFormat.OpenXml.Spreadsheet.PageSetup = MyBase.WorkDocument.GetPageSetup(index)
+        Dim answerPageSetup As DocumentFormat.OpenXml.Spreadsheet.PageSetup = MyBase.AnswerDocument.GetPageSetup(answerIndex)
 
-        If workTargetSheet Is Nothing Then
+        If workPageSetup Is Nothing Then
             Return False
         Else
 
             ' Both page counts must match the model. The schema default for each is 1, which
             ' means one page in that direction.
             If MyBase.IsSameVal_OpenXmlSimpleType(Of DocumentFormat.OpenXml.UInt32Value)(
-                    workTargetSheet.FitToHeight, answerTargetSheet.FitToHeight, Nothing) = False Then Return False
+                    workPageSetup.FitToHeight, answerPageSetup.FitToHeight, Nothing) = False Then Return False
 
             If MyBase.IsSameVal_OpenXmlSimpleType(Of DocumentFormat.OpenXml.UInt32Value)(
-                    workTargetSheet.FitToWidth, answerTargetSheet.FitToWidth, Nothing) = False Then Return False
+                    workPageSetup.FitToWidth, answerPageSetup.FitToWidth, Nothing) = False Then Return False
 
         End If
 
@@ -75,29 +75,29 @@ Public Class Verifier3_2_5
         ' neither does, the check goes on.
         If workSheetProperties Is Nothing Xor answerSheetProperties Is Nothing Then Return False
 
-        Dim workTargetSheet As DocumentFormat.OpenXml.Spreadsheet.PageSetup = MyBase.WorkDocument.GetPageSetup(index)
-        Dim answerTargetSheet As DocumentFormat.OpenXml.Spreadsheet.PageSetup = MyBase.AnswerDocument.GetPageSetup(answerIndex)
+        Dim workPageSetup As DocumentFormat.OpenXml.Spreadsheet.PageSetup = MyBase.WorkDocument.GetPageSetup(index)
+        Dim answerPageSetup As DocumentFormat.OpenXml.Spreadsheet.PageSetup = MyBase.AnswerDocument.GetPageSetup(answerIndex)
 
         ' A missing pageSetup fails before the page values are compared.
-        If workTargetSheet Is Nothing Then
+        If workPageSetup Is Nothing Then
             Return False
         Else
 
             '用紙サイズ
             If MyBase.IsSameVal_OpenXmlSimpleType(Of DocumentFormat.OpenXml.UInt32Value)(
-                    workTargetSheet.PaperSize, answerTargetSheet.PaperSize, Nothing) = False Then Return False
+                    workPageSetup.PaperSize, answerPageSetup.PaperSize, Nothing) = False Then Return False
 
             '印刷の向き
             If MyBase.IsSameVal_OpenXmlSimpleType(Of DocumentFormat.OpenXml.EnumValue(Of DocumentFormat.OpenXml.Spreadsheet.OrientationValues))(
-                    workTargetSheet.Orientation, answerTargetSheet.Orientation, Nothing) = False Then Return False
+                    workPageSetup.Orientation, answerPageSetup.Orientation, Nothing) = False Then Return False
 
             '横方向の解像度
             If MyBase.IsSameVal_OpenXmlSimpleType(Of DocumentFormat.OpenXml.UInt32Value)(
-                    workTargetSheet.HorizontalDpi, answerTargetSheet.HorizontalDpi, Nothing) = False Then Return False
+                    workPageSetup.HorizontalDpi, answerPageSetup.HorizontalDpi, Nothing) = False Then Return False
 
             '縦方向の解像度
             If MyBase.IsSameVal_OpenXmlSimpleType(Of DocumentFormat.OpenXml.UInt32Value)(
-                    workTargetSheet.VerticalDpi, answerTargetSheet.VerticalDpi, Nothing) = False Then Return False
+                    workPageSetup.VerticalDpi, answerPageSetup.VerticalDpi, Nothing) = False Then Return False
 
         End If
 

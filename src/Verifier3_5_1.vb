@@ -12,7 +12,7 @@ Public Class Verifier3_5_1
     ''' <summary>
     ''' {0} is the row number, so row 6 gives RIGHT(A6).
     ''' </summary>
-    Private Const ExpectedFomula As String = "RIGHT(A{0})"
+    Private Const ExpectedFormula As String = "RIGHT(A{0})"
 
     ''' <summary>
     ''' 検証を行う
@@ -29,7 +29,7 @@ Public Class Verifier3_5_1
         ' that row.
         For rowNumWork = 6 To 49
             '' 行ごとに期待する数式を作成して比較する
-            Dim formulaList As New List(Of String)({String.Format(ExpectedFomula, rowNumWork)})
+            Dim formulaList As New List(Of String)({String.Format(ExpectedFormula, rowNumWork)})
             If Not IsSameFormulaA1(targetIndexWork, rowNumWork, "K", targetIndexAnswer, formulaList) Then
                 Return False
             End If

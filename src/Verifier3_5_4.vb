@@ -132,14 +132,14 @@ Public Class Verifier3_5_4
     End Function
 
     ''' <summary>
-    ''' arg1 is the reference value, and both bounds are inclusive. For arg1 = 500 and
-    ''' allowPercent = 20, arg0 passes from 400 to 600. If arg1 is 0, only 0 passes.
+    ''' answerValue is the reference value, and both bounds are inclusive. For answerValue = 500 and
+    ''' allowPercent = 20, workValue passes from 400 to 600. If answerValue is 0, only 0 passes.
     ''' </summary>
-    Private Function IsAllowValue(arg0 As Long, arg1 As Long, allowPercent As Integer) As Boolean
-        Dim left As Double = arg1 * (100 - allowPercent) / 100
-        Dim right As Double = arg1 * (100 + allowPercent) / 100
+    Private Function IsAllowValue(workValue As Long, answerValue As Long, allowPercent As Integer) As Boolean
+        Dim left As Double = answerValue * (100 - allowPercent) / 100
+        Dim right As Double = answerValue * (100 + allowPercent) / 100
 
-        If left <= arg0 AndAlso arg0 <= right Then
+        If left <= workValue AndAlso workValue <= right Then
             Return True
         Else
             Return False

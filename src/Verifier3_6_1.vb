@@ -77,25 +77,24 @@ Public Class Verifier3_6_1
         'Column:H
         For Each kvp In TableColumnLetterList
             Dim key = kvp.Key
-            Dim fWorkTableColum As CalculatedColumnFormula = workTablecolumn(key).CalculatedColumnFormula
-            Dim fAnswerTableColum As CalculatedColumnFormula = answerTablecolumn(key).CalculatedColumnFormula
+            Dim workCalculatedColumnFormula As CalculatedColumnFormula = workTablecolumn(key).CalculatedColumnFormula
+            Dim answerCalculatedColumnFormula As CalculatedColumnFormula = answerTablecolumn(key).CalculatedColumnFormula
 
             ' Three cases. If the answer has no calculated formula, the learner must not have
             ' one. If only the learner lacks one, each cell is checked. Otherwise the table
             ' formula must be in the list, or else every cell must pass.
             If answerTablecolumn(key).CalculatedColumnFormula Is Nothing Then
-                If fWorkTableColum IsNot Nothing Then
+                If workCalculatedColumnFormula IsNot Nothing Then
                     Return False
                 End If
-            ElseIf fWorkTableColum Is Nothing Then
+            ElseIf workCalculatedColumnFormula Is Nothing Then
                 If Not IsSameCellFormulaA1(workSheetIndex, key) Then
                     Return False
                 End If
             Else
                 ' InnerText has no leading "=", matching the list entries.
-                Dim sqrt As String = fWorkTableColum.InnerText
-                Dim isContains As Boolean = ExpectedFormulaList.Contains(sqrt)
-                If Not isContains AndAlso Not IsSameCellFormulaA1(workSheetIndex, key) Then
+                Dim workFormula As String = workCalculatedColumnFormula.InnerText
+                If Not ExpectedFormulaList.Contains(workFormula) AndAlso Not IsSameCellFormulaA1(workSheetIndex, key) Then
                     Return False
                 End If
             End If

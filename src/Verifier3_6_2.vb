@@ -96,8 +96,8 @@ Public Class Verifier3_6_2
 
         '■■■計算列が追加されていること
         ' 計算列が移設されていること(と思われるテーブル列が空欄であること)
-        For Each tableIndex As KeyValuePair(Of Integer, String) In TableColumnLetterList
-            Dim tableColumnIndex As Integer = tableIndex.Key
+        For Each kvp As KeyValuePair(Of Integer, String) In TableColumnLetterList
+            Dim tableColumnIndex As Integer = kvp.Key
 
             Dim workCalculatedColumnFormula As CalculatedColumnFormula = workTableColumns(tableColumnIndex).CalculatedColumnFormula
             Dim answerCalculatedColumnFormula As CalculatedColumnFormula = answerTableColumns(tableColumnIndex).CalculatedColumnFormula
