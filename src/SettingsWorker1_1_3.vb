@@ -35,9 +35,9 @@ Public Class SettingsWorker1_1_3
 
     Protected Overrides Sub BackupSettingsInner(ByVal mode As RestoreMode)
 
-        Dim regAcessVBOM As RegistoryInfo(Of Integer) = ExcelRegistry(Of Integer).EnableFromTextLegacyConnector.GetRegistoryInfo()
+        Dim regInfo As RegistoryInfo(Of Integer) = ExcelRegistry(Of Integer).EnableFromTextLegacyConnector.GetRegistoryInfo()
 
-        Dim vals As Values = New Values() With {.EnableFromTextLegacyConnector = regAcessVBOM.Value}
+        Dim vals As Values = New Values() With {.EnableFromTextLegacyConnector = regInfo.Value}
 
         Select Case mode
             Case RestoreMode.Normal

@@ -66,7 +66,7 @@ Public Class Verifier4_5_4
             Return False
         End If
 
-        If Not IsSameDataLables(workBarChart, answerBarChart) Then
+        If Not IsSameDataLabels(workBarChart, answerBarChart) Then
             Return False
         End If
 
@@ -93,7 +93,7 @@ Public Class Verifier4_5_4
     ''' <summary>
     ''' データラベルの表示
     ''' </summary>
-    Private Function IsSameDataLables(work As C.BarChart, answer As C.BarChart) As Boolean
+    Private Function IsSameDataLabels(work As C.BarChart, answer As C.BarChart) As Boolean
 
         ' The six visibility flags of the chart-level data labels must each match the answer's,
         ' checked in order. The first mismatch fails.
@@ -182,17 +182,17 @@ Public Class Verifier4_5_4
         End If
         If workStringRef Is Nothing OrElse answerStringRef Is Nothing Then Return False
 
-        Dim workSerieFormula As String = workStringRef.StrRefExtensionList?.InnerText
-        Dim answerSerieFormula As String = answerStringRef.StrRefExtensionList?.InnerText
+        Dim workExtensionListText As String = workStringRef.StrRefExtensionList?.InnerText
+        Dim answerExtensionListText As String = answerStringRef.StrRefExtensionList?.InnerText
 
-        If Not String.Equals(workSerieFormula, answerSerieFormula) Then
+        If Not String.Equals(workExtensionListText, answerExtensionListText) Then
             Return False
         End If
 
-        Dim workSerieFormula2 As String = workStringRef.Elements(Of C.Formula).FirstOrDefault.Text
-        Dim answerSerieFormula2 As String = answerStringRef.Elements(Of C.Formula).FirstOrDefault.Text
+        Dim workCategoryFormula As String = workStringRef.Elements(Of C.Formula).FirstOrDefault.Text
+        Dim answerCategoryFormula As String = answerStringRef.Elements(Of C.Formula).FirstOrDefault.Text
 
-        If Not workSerieFormula2.Equals(answerSerieFormula2) Then
+        If Not workCategoryFormula.Equals(answerCategoryFormula) Then
             Return False
         End If
 

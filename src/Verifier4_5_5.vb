@@ -15,18 +15,18 @@ Public Class Verifier4_5_5
         If workIndex < 0 Then Return False
 
         Dim ws As Worksheet = WorkDocument.GetWorkSheetPart(workIndex).Worksheet
-        Dim awa As Worksheet = AnswerDocument.GetWorkSheetPart(answerIndex).Worksheet
-        Dim wsv As SheetViews = ws.SheetViews
-        Dim awav As SheetViews = awa.SheetViews
+        Dim answerWs As Worksheet = AnswerDocument.GetWorkSheetPart(answerIndex).Worksheet
+        Dim workSheetViews As SheetViews = ws.SheetViews
+        Dim answerSheetViews As SheetViews = answerWs.SheetViews
 
         ' Count is the number of child sheet views. A different count fails before only the first
         ' view of each sheet is compared.
-        If wsv.Count <> awav.Count Then
+        If workSheetViews.Count <> answerSheetViews.Count Then
             Return False
         End If
 
-        Dim workSheetView As SheetView = wsv.Elements(Of SheetView).FirstOrDefault
-        Dim answerSheetView As SheetView = awav.Elements(Of SheetView).FirstOrDefault
+        Dim workSheetView As SheetView = workSheetViews.Elements(Of SheetView).FirstOrDefault
+        Dim answerSheetView As SheetView = answerSheetViews.Elements(Of SheetView).FirstOrDefault
 
         ' シートの数式表示の設定を確認
         If Not IsSameVal_OpenXmlSimpleType(workSheetView.ShowFormulas, answerSheetView.ShowFormulas) Then

@@ -15,11 +15,11 @@ Public Class Verifier4_5_7
 
         'プロパティ 件名が正しく入力されていることを確認
         Dim workSubject As String = WorkOfficeDocument.Properties.Subject()
-        Dim awaSubject As String = AnswerOfficeDocument.Properties.Subject()
+        Dim answerSubject As String = AnswerOfficeDocument.Properties.Subject()
 
         ' The subject follows the same rule as the title.
         If workSubject Is Nothing Then Return False
-        If Not workSubject.Equals(awaSubject) Then Return False
+        If Not workSubject.Equals(answerSubject) Then Return False
 
         Return True
     End Function
