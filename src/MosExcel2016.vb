@@ -71,21 +71,21 @@ Public Class Verifier5_4_4
         Dim chartExOnAnswer As OpenXmlPart = drawingsPartOnAnswer.Parts.FirstOrDefault().OpenXmlPart ' 5-4-1
 
         ' グラフの数が同じであることを確認する 5-4-1
-        Dim chartExList1 As XmlNodeList = Me.GetXmlNodeListByTagName(chartExOnWork, TagCxSeries)
-        Dim chartExList2 As XmlNodeList = Me.GetXmlNodeListByTagName(chartExOnAnswer, TagCxSeries)
+        Dim seriesListOnWork As XmlNodeList = Me.GetXmlNodeListByTagName(chartExOnWork, TagCxSeries)
+        Dim seriesListOnAnswer As XmlNodeList = Me.GetXmlNodeListByTagName(chartExOnAnswer, TagCxSeries)
         ' Series are paired by document order below, so the counts must match first.
-        If Not chartExList1.Count = chartExList2.Count Then
+        If Not seriesListOnWork.Count = seriesListOnAnswer.Count Then
             Return False
         End If
 
         ' グラフの種類を確認する 5-4-2
-        For i As Integer = 0 To chartExList1.Count - 1
-            Dim onWork = chartExList1(i)
-            Dim onAnswer = chartExList2(i)
+        For i As Integer = 0 To seriesListOnWork.Count - 1
+            Dim seriesOnWork = seriesListOnWork(i)
+            Dim seriesOnAnswer = seriesListOnAnswer(i)
 
             ' A work series without layoutId fails, and series must appear in the same order as in
             ' the answer.
-            If onWork.Attributes(LayoutId) Is Nothing OrElse Not onWork.Attributes(LayoutId).Value.Equals(onAnswer.Attributes(LayoutId).Value) Then
+            If seriesOnWork.Attributes(LayoutId) Is Nothing OrElse Not seriesOnWork.Attributes(LayoutId).Value.Equals(seriesOnAnswer.Attributes(LayoutId).Value) Then
                 Return False
             End If
         Next
@@ -157,19 +157,19 @@ Public Class Verifier5_4_4
             xml.Load(stream)
         End Using
 
-        Dim o As New List(Of T)
+        Dim elements As New List(Of T)
         Dim lstNodes As XmlNodeList = xml.GetElementsByTagName(tagName)
 
         ' コンストラクタに渡す引数の型を指定する
-        Dim cInfo As ConstructorInfo = GetType(T).GetConstructor(New List(Of Type)(New Type() {GetType(String)}).ToArray())
+        Dim cInfo As ConstructorInfo = GetType(T).GetConstructor(New Type() {GetType(String)})
         For i As Integer = 0 To lstNodes.Count - 1
             Dim node As XmlNode = lstNodes(i)
             ' Each element is built from the node's OuterXml string, so it stands apart from the
             ' loaded XmlDocument.
-            o.Add(CType(cInfo.Invoke(New List(Of Object)(New Object() {node.OuterXml}).ToArray()), T))
+            elements.Add(CType(cInfo.Invoke(New Object() {node.OuterXml}), T))
         Next
 
-        Return o
+        Return elements
 
     End Function
 

@@ -21,8 +21,8 @@ Public Class Verifier5_1_3
         Dim answerSheetIndex As Integer = AnswerDocument.GetSheetIndex(TargetSheetName)
         ' The learner's sheet must hold exactly one two-cell anchor. None, or any extra
         ' drawing, fails before the chart is compared.
-        Dim workTwoCellAncors As IEnumerable(Of TwoCellAnchor) = WorkDocument.GetTwoCellAncor(workSheetIndex, False)
-        If workTwoCellAncors Is Nothing OrElse workTwoCellAncors.Count <> 1 Then
+        Dim workTwoCellAnchors As IEnumerable(Of TwoCellAnchor) = WorkDocument.GetTwoCellAncor(workSheetIndex, False)
+        If workTwoCellAnchors Is Nothing OrElse workTwoCellAnchors.Count <> 1 Then
             Return False
         End If
 
@@ -71,7 +71,7 @@ Public Class Verifier5_1_3
         End If
 
         ' データラベルの表示に関する設定が異なる場合、Falseを返す
-        If Not Me.IsSameDataLables(workBarChart, answerBarChart) Then
+        If Not Me.IsSameDataLabels(workBarChart, answerBarChart) Then
             Return False
         End If
 
@@ -102,7 +102,7 @@ Public Class Verifier5_1_3
     ''' Compares the six show flags of the DataLabels element placed directly under each
     ''' BarChart. Labels set on individual series are not read here.
     ''' </summary>
-    Private Function IsSameDataLables(ByVal work As BarChart, ByVal answer As BarChart) As Boolean
+    Private Function IsSameDataLabels(ByVal work As BarChart, ByVal answer As BarChart) As Boolean
 
         Dim workDataLabels As DataLabels = work.Elements(Of DataLabels)().FirstOrDefault()
         Dim answerDataLabels As DataLabels = answer.Elements(Of DataLabels)().FirstOrDefault()

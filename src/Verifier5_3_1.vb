@@ -38,10 +38,10 @@ Public Class Verifier5_3_1
         End If
 
         ' 書式設定
-        For Each curCharColIdxStr As String In TargetColumnLetterList
+        For Each curColLetter As String In TargetColumnLetterList
             ' 列文字列を数値に変換する
             Dim curColIdx As Integer
-            curColIdx = SpreadsheetDocument.GetColumnNumberFromLetter(curCharColIdxStr)
+            curColIdx = SpreadsheetDocument.GetColumnNumberFromLetter(curColLetter)
 
             ' ある列の行番号1:書式設定の検証
             If Not IsSameCellStyle(targetSheetIndex, 1, curColIdx, answerSheetIndex) Then
@@ -54,12 +54,12 @@ Public Class Verifier5_3_1
             End If
 
             ' ある列の行番号1:「文字の配置」の検証
-            If Not IsSameCellAlign(targetSheetIndex, 1, curCharColIdxStr, answerSheetIndex) Then
+            If Not IsSameCellAlign(targetSheetIndex, 1, curColLetter, answerSheetIndex) Then
                 Return False
             End If
 
             ' ある列の行番号2:「文字の配置」の検証
-            If Not IsSameCellAlign(targetSheetIndex, 2, curCharColIdxStr, answerSheetIndex) Then
+            If Not IsSameCellAlign(targetSheetIndex, 2, curColLetter, answerSheetIndex) Then
                 Return False
             End If
         Next

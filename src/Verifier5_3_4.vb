@@ -15,24 +15,24 @@ Public Class Verifier5_3_4
     Const RealTargetAddress As String = "A4:G79"
 
     Protected Overrides Function VerifyInner() As Boolean
-        Dim practiceSheetIdx As Integer = Me.WorkDocument.GetSheetIndex(TargetSheetName)
+        Dim workSheetIdx As Integer = Me.WorkDocument.GetSheetIndex(TargetSheetName)
         Dim answerSheetIdx As Integer = Me.AnswerDocument.GetSheetIndex(TargetSheetName)
         ' A missing sheet fails the task.
-        If practiceSheetIdx < 0 Then
+        If workSheetIdx < 0 Then
             Return False
         End If
 
         ' Reference must equal the address string exactly (ordinal), so "a4:h79" does not match.
-        Dim practiceTable As Table = Me.WorkDocument.GetTables(practiceSheetIdx).FirstOrDefault(Function(t) t.Reference.Value.Equals(PracticeTargetAddress))
+        Dim workTable As Table = Me.WorkDocument.GetTables(workSheetIdx).FirstOrDefault(Function(t) t.Reference.Value.Equals(PracticeTargetAddress))
         Dim answerTable As Table = Me.AnswerDocument.GetTables(answerSheetIdx).FirstOrDefault(Function(t) t.Reference.Value.Equals(PracticeTargetAddress))
 
         '練習問題 タイトル文字列
-        If (Not IsSameTableAltText(practiceTable, answerTable)) Then
+        If (Not IsSameTableAltText(workTable, answerTable)) Then
             Return False
         End If
 
         '練習問題 テーブル
-        If (Not IsSameVal_OpenXmlSimpleType(practiceTable.Name, answerTable.Name, Nothing)) Then
+        If (Not IsSameVal_OpenXmlSimpleType(workTable.Name, answerTable.Name, Nothing)) Then
             Return False
         End If
 
@@ -40,19 +40,19 @@ Public Class Verifier5_3_4
     End Function
 
     Protected Overrides Function VerifyRealInner() As Boolean
-        Dim practiceSheetIdx As Integer = Me.WorkDocument.GetSheetIndex(TargetSheetName)
+        Dim workSheetIdx As Integer = Me.WorkDocument.GetSheetIndex(TargetSheetName)
         Dim answerSheetIdx As Integer = Me.AnswerDocument.GetSheetIndex(TargetSheetName)
-        If practiceSheetIdx < 0 Then
+        If workSheetIdx < 0 Then
             Return False
         End If
 
-        Dim practiceTable As New Table
+        Dim workTable As New Table
 
-        practiceTable = Me.WorkDocument.GetTables(practiceSheetIdx).FirstOrDefault(Function(t) t.Reference.Value.Equals(PracticeTargetAddress))
-        If practiceTable Is Nothing Then
+        workTable = Me.WorkDocument.GetTables(workSheetIdx).FirstOrDefault(Function(t) t.Reference.Value.Equals(PracticeTargetAddress))
+        If workTable Is Nothing Then
             ' Exam mode only: if no A4:H79 table exists, a table one column narrower, A4:G79, is
             ' accepted.
-            practiceTable = Me.WorkDocument.GetTables(practiceSheetIdx).FirstOrDefault(Function(t) t.Reference.Value.Equals(RealTargetAddress))
+            workTable = Me.WorkDocument.GetTables(workSheetIdx).FirstOrDefault(Function(t) t.Reference.Value.Equals(RealTargetAddress))
         End If
 
         ' The answer table is always looked up at A4:H79, whichever range the learner's table
@@ -60,12 +60,12 @@ Public Class Verifier5_3_4
         Dim answerTable As Table = Me.AnswerDocument.GetTables(answerSheetIdx).FirstOrDefault(Function(t) t.Reference.Value.Equals(PracticeTargetAddress))
 
         '練習問題 タイトル文字列
-        If (Not IsSameTableAltText(practiceTable, answerTable)) Then
+        If (Not IsSameTableAltText(workTable, answerTable)) Then
             Return False
         End If
 
         '練習問題 テーブル
-        If (Not IsSameVal_OpenXmlSimpleType(practiceTable.Name, answerTable.Name, Nothing)) Then
+        If (Not IsSameVal_OpenXmlSimpleType(workTable.Name, answerTable.Name, Nothing)) Then
             Return False
         End If
 

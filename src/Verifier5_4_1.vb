@@ -183,7 +183,7 @@ Public Class Verifier5_4_1
             Return False
         End If
 
-        If Not IsSameDataLables(workDataLabels, answerDataLabels) Then
+        If Not IsSameDataLabels(workDataLabels, answerDataLabels) Then
             Return False
         End If
 
@@ -209,7 +209,7 @@ Public Class Verifier5_4_1
     ''' <summary>
     ''' Compares the seven show flags one by one and fails on the first that differs.
     ''' </summary>
-    Private Function IsSameDataLables(ByVal work As DataLabels, ByVal answer As DataLabels) As Boolean
+    Private Function IsSameDataLabels(ByVal work As DataLabels, ByVal answer As DataLabels) As Boolean
         If work Is Nothing AndAlso answer Is Nothing Then
             Return True
         End If
@@ -328,11 +328,11 @@ Public Class Verifier5_4_1
             Return False
         End If
 
-        Dim workdDataPoints = workStringReference.StringCache.Elements(Of StringPoint)().ToList()
+        Dim workDataPoints = workStringReference.StringCache.Elements(Of StringPoint)().ToList()
         Dim answerDataPoints = answerStringReference.StringCache.Elements(Of StringPoint)().ToList()
 
-        For i = 0 To workdDataPoints.Count() - 1
-            Dim workStr = workdDataPoints(i)
+        For i = 0 To workDataPoints.Count() - 1
+            Dim workStr = workDataPoints(i)
             Dim answerStr = answerDataPoints(i)
 
             If Not workStr.NumericValue.InnerText.Equals(answerStr.NumericValue.InnerText) Then

@@ -66,11 +66,11 @@ Public Class Verifier5_4_3
         If IsExistEither(workTitle, answerTitle) Then Return False
 
         Dim workParagraphs As IEnumerable(Of Paragraph) = workTitle.Descendants(Of Paragraph)()
-        Dim answerParagrapy As IEnumerable(Of Paragraph) = answerTitle.Descendants(Of Paragraph)()
+        Dim answerParagraphs As IEnumerable(Of Paragraph) = answerTitle.Descendants(Of Paragraph)()
 
         ' The paragraph counts are compared before the text. The same title text split across a
         ' different number of paragraphs fails here.
-        If Not workParagraphs.Count() = answerParagrapy.Count() Then Return False
+        If Not workParagraphs.Count() = answerParagraphs.Count() Then Return False
         Dim workTitleString As String = GetGraphTitle(workChart)
         Dim answerTitleString As String = GetGraphTitle(answerChart)
         ' This is an ordinal, case-sensitive comparison, so any difference in spacing or width
@@ -122,7 +122,7 @@ Public Class Verifier5_4_3
         Dim answerDatalabels As DataLabels = answerChartGroup.Elements(Of DataLabels).FirstOrDefault
         ' VaryColors decides whether each slice gets its own colour, so it must match the answer.
         If Not IsSameVal_OpenXmlSimpleType(workChartGroup.VaryColors.Val, answerChartGroup.VaryColors.Val) Then Return False
-        If Not IsSameDataLables(workDatalabels, answerDatalabels) Then Return False
+        If Not IsSameDataLabels(workDatalabels, answerDatalabels) Then Return False
 
         Dim workPieSeries As PieChartSeries = workChartGroup.Elements(Of PieChartSeries).FirstOrDefault
         Dim answerPieSeries As PieChartSeries = answerChartGroup.Elements(Of PieChartSeries).FirstOrDefault
@@ -147,7 +147,7 @@ Public Class Verifier5_4_3
         Return True
     End Function
 
-    Private Function IsSameDataLables(work As DataLabels, answer As DataLabels) As Boolean
+    Private Function IsSameDataLabels(work As DataLabels, answer As DataLabels) As Boolean
         If Nothing Is work AndAlso Nothing Is answer Then Return True
         If IsExistEither(work, answer) Then Return False
 
@@ -165,11 +165,11 @@ Public Class Verifier5_4_3
         Dim workValues As Values = work.Elements(Of Values).FirstOrDefault
         Dim answerValues As Values = answer.Elements(Of Values).FirstOrDefault
 
-        Dim workNumberReference As String = workValues.NumberReference.Formula.InnerText
-        Dim answerNumberReference As String = answerValues.NumberReference.Formula.InnerText
+        Dim workFormula As String = workValues.NumberReference.Formula.InnerText
+        Dim answerFormula As String = answerValues.NumberReference.Formula.InnerText
         ' The series range is compared as exact formula text. A range that points at the same
         ' cells but is written differently, such as relative instead of absolute, fails.
-        If Not workNumberReference.Equals(answerNumberReference) Then Return False
+        If Not workFormula.Equals(answerFormula) Then Return False
 
         Return True
     End Function
@@ -209,10 +209,10 @@ Public Class Verifier5_4_3
         Dim workStringReference As StringReference = workCategoryAxisData.StringReference
         Dim answerStringReference As StringReference = answerCategoryAxisData.StringReference
 
-        Dim workNumberReference As String = workStringReference.Formula.InnerText
-        Dim answerNumberReference As String = answerStringReference.Formula.InnerText
+        Dim workFormula As String = workStringReference.Formula.InnerText
+        Dim answerFormula As String = answerStringReference.Formula.InnerText
 
-        If Not workNumberReference.Equals(answerNumberReference) Then Return False
+        If Not workFormula.Equals(answerFormula) Then Return False
         If Not workStringReference.StringCache.PointCount.Val.Value = answerStringReference.StringCache.PointCount.Val.Value Then Return False
 
         Dim workItems As List(Of StringPoint) = workStringReference.StringCache.Elements(Of StringPoint)().ToList()
