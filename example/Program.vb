@@ -28,7 +28,7 @@ Module Program
                 Return If(passed, 0, 1)
 
             Case "settings"
-                ' The steps run in one process, as in the host: the workers keep their backups in memory.
+                ' The steps run in one process, as in the host: the registry workers keep their backups in memory.
                 Dim worker = CType(CreateByName(args(1)), AbstractSettingsWorker)
                 Dim mode = If(args.Length > 2 AndAlso args(2) = "action", AbstractSettingsWorker.RestoreMode.Action, AbstractSettingsWorker.RestoreMode.Normal)
                 For Each stepName In args.Skip(3)
